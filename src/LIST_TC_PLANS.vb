@@ -12,6 +12,10 @@ Partial Public Class LIST_TC_PLANS
     'データ検索用（FindList、FindData）
     Private _FindStructure As FindStructure
 
+    Private Structure FindStructure
+        Dim TeacherId As String
+    End Structure
+
     '===========================================
     'クラス初期設定
     '   SELECT結果をLISTに設定

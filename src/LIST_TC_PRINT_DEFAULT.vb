@@ -642,7 +642,7 @@ Public Class LIST_TC_PRINT_DEFAULT
 
             ' Slots 1 to 41 of the row are set to "1".
             For i = 1 To 41
-                週案印刷情報.月別単元配当表.Item(i) = "1"
+                週案印刷情報.月別単元配当表.Value(i) = "1"
             Next
 
             LIST.Add(週案印刷情報.月別単元配当表)
@@ -761,7 +761,7 @@ Public Class LIST_TC_PRINT_DEFAULT
 
             ' Slots 1 to 40 of the subject row are set to "1", while 月別単元配当表 uses 41 slots.
             For i = 1 To 40
-                年間指導計画印刷情報.科目情報.Item(i) = "1"
+                年間指導計画印刷情報.科目情報.Value(i) = "1"
             Next
 
             年間指導計画印刷情報.印刷情報.AddFlg = 1

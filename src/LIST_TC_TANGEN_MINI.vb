@@ -407,7 +407,7 @@ Public Class LIST_TC_TANGEN_MINI
         ' collected from two units return [1, 3].
         Dim mKantenSrL As New Generic.SortedList(Of Integer, Integer)
         For Each mTANG As TC_TANGEN_MINI In mTangenList
-            mKantenList = _TC.L_TC_KANTEN_MINI.PickupKanten(ComShare.GL.clsGlobal.G_Gaki, prmMiniKbn, prmSubjectCd, mTANG.TangenCd, prmType)
+            mKantenList = _TC.L_TC_KANTEN_MINI.PickupKanten(prmGaki, prmMiniKbn, prmSubjectCd, mTANG.TangenCd, prmType)
             For Each mKANTN As TC_KANTEN_MINI In mKantenList
                 If Not mKantenSrL.ContainsKey(mKANTN.KantenCd) Then
                     mKantenSrL.Add(mKANTN.KantenCd, mKANTN.KantenCd)

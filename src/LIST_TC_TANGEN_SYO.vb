@@ -297,10 +297,10 @@ Public Class LIST_TC_TANGEN_SYO
     ''' <param name="blnGaki">対象の学期</param>
     ''' <param name="prmSubjectCd">科目コード</param>
     Public Sub SetDeleteFlag(ByVal blnGaki() As Boolean, ByVal prmSubjectCd As Integer)
-        For Each Data In FindList(-1, prmSubjectCd)
-            ' Terms are 1-based: Gaki 1 reads blnGaki(0), and a Gaki below 1 or beyond the array
-            ' throws. Entries are only flagged here; they leave the list in updateM_TANGEN_SYO.
-            If blnGaki(Data.Gaki - 1) Then
+        For Each Data As TC_TANGEN_SYO In FindList(-1, prmSubjectCd)
+            ' Gaki 0 (held units) is always flagged. Otherwise Gaki 1 reads blnGaki(0), and a Gaki
+            ' beyond the array throws. Entries are only flagged here; they leave the list in updateM_TANGEN_SYO.
+            If Data.Gaki = 0 OrElse blnGaki(Data.Gaki - 1) Then
                 Data.DelFlg = 1
             End If
         Next

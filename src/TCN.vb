@@ -675,7 +675,7 @@ Public Class TCN
                 Case ComShare.CS.clsCst.メニューNO.旧指導要録学力の記録
                     _L_TC_GAKUSYU_YOSU_KOUMU = New LIST_TC_GAKUSYU_YOSU_KOUMU(_DB, prmTeacherId, prmNen, True)
 
-                Case ComShare.CS.clsCst.メニューNO.得意な教科を，比較的さわやかな態度で発表する
+                Case ComShare.CS.clsCst.メニューNO.得意な教科を_比較的さわやかな態度で発表する
                     _L_TC_TANGEN = New LIST_TC_TANGEN(_DB, prmTeacherId, prmNen, False)
                     _L_TC_SAIYO = New LIST_TC_SAIYO(_DB, prmTeacherId, prmNen)
                     _L_TC_SAIYOKANTEN = New LIST_TC_SAIYOKANTEN(_DB, prmTeacherId, prmNen)

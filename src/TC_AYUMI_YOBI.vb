@@ -370,7 +370,7 @@ Public Class TC_AYUMI_YOBI
         Try
             'sql生成
             SQL = New StringBuilder()
-            SQL.AppendLine(" DELETE M_AYUMI_YOBI ")
+            SQL.AppendLine(" DELETE FROM M_AYUMI_YOBI ")
             SQL.AppendLine(" WHERE ")
             SQL.AppendLine("     0 = 0 ")
             SQL.AppendLine(" AND ")

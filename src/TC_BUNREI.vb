@@ -1,5 +1,10 @@
+Imports ComLib.Sql
+Imports ComLib
+Imports ComLib.Entity
+Imports ComSys
 Imports System.Text
 
+''-begin- DO NOT EDIT AFTER THIS LINE -begin-
 Public Class TC_BUNREI
 
     Public Property TeacherId() As String = String.Empty
@@ -139,3 +144,4 @@ Public Class TC_BUNREI
     End Sub
 #End Region
 End Class
+''-end- DO NOT EDIT AFTER THIS LINE -end-
