@@ -54,6 +54,8 @@ Public Class LIST_TC_CLASS
                     Tmp.ClassKbn = ComShare.clsUtil.gfncNullDefInt(drwData("ClassKbn").ToString)
                     Tmp.Nen = ComShare.clsUtil.gfncNullDefInt(drwData("Nen").ToString)
                     Tmp.Kumi = drwData("Kumi").ToString
+                    Tmp.ClassNo = ComShare.clsUtil.gfncNullDefInt(drwData("ClassNo").ToString)
+                    Tmp.SubjectCd = ComShare.clsUtil.gfncNullDefInt(drwData("SubjectCd").ToString)
                     Tmp.OpenFlg = ComShare.clsUtil.gfncNullDefInt(drwData("OpenFlg").ToString)
 
                     LIST.Add(Tmp)
@@ -80,6 +82,8 @@ Public Class LIST_TC_CLASS
             stbSQL.AppendLine("     ,A.ClassKbn")
             stbSQL.AppendLine("     ,A.Nen")
             stbSQL.AppendLine("     ,A.Kumi")
+            stbSQL.AppendLine("     ,A.ClassNo")
+            stbSQL.AppendLine("     ,A.SubjectCd")
             stbSQL.AppendLine("     ,A.OpenFlg")
             stbSQL.AppendLine(" FROM ")
             stbSQL.AppendLine("     M_CLASS A ")

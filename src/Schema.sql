@@ -70,6 +70,8 @@ CREATE TABLE M_CLASS (
     Nen INT,
     Kumi TEXT,
     ClassKbn INT,
+    ClassNo INT,
+    SubjectCd INT,
     OpenFlg INT,
     PRIMARY KEY (TeacherId, ClassId)
 );
