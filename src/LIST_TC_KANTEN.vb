@@ -610,6 +610,10 @@ Public Class LIST_TC_KANTEN
         '========================================
         ' KEYが存在するか確認
         '========================================
+        _FindStructure.TeacherId = String.Empty
+        _FindStructure.Nen = -1
+        _FindStructure.PKantenCd = -1
+        _FindStructure.CKantenCd = -1
         _FindStructure.Gaki = -1
         _FindStructure.SubjectCd = prmDAT.SubjectCd
         _FindStructure.TangenCd = prmDAT.TangenCd

@@ -299,6 +299,8 @@ Public Class LIST_TC_SAIYO
     Public Sub SetData(prmDAT As TC_SAIYO)
 
         With _FindStructure
+            .TeacherId = String.Empty
+            .Nen = -1
             .Gaki = prmDAT.Gaki
             .SubjectCd = prmDAT.SubjectCd
 
@@ -322,6 +324,8 @@ Public Class LIST_TC_SAIYO
     Public Sub SetDataHojobo(prmDAT As TC_SAIYO, prmNyuuryokuKbn As Boolean, prmOmomi As Boolean)
 
         With _FindStructure
+            .TeacherId = String.Empty
+            .Nen = -1
             .Gaki = prmDAT.Gaki
             .SubjectCd = prmDAT.SubjectCd
 

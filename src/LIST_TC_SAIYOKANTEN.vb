@@ -273,11 +273,12 @@ Public Class LIST_TC_SAIYOKANTEN
     End Sub
 
     ''' <summary>
-    ''' Only Gaki, SubjectCd, TestKbn and KantenCd are set here; the TeacherId and Nen filters stay
-    ''' as the previous search left them. The flags choose which value pairs are copied, and DelFlg
-    ''' is always copied.
+    ''' Matches on Gaki, SubjectCd, TestKbn and KantenCd; TeacherId and Nen are wildcards. The
+    ''' flags choose which value pairs are copied, and DelFlg is always copied.
     ''' </summary>
     Public Sub SetData(ByVal prmDAT As TC_SAIYOKANTEN, ByVal prmHyokaKijun As Boolean, ByVal prmOmomi As Boolean)
+        _FindStructure.TeacherId = String.Empty
+        _FindStructure.Nen = -1
         _FindStructure.Gaki = prmDAT.Gaki
         _FindStructure.SubjectCd = prmDAT.SubjectCd
         _FindStructure.TestKbn = prmDAT.TestKbn

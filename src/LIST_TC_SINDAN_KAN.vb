@@ -172,9 +172,8 @@ Public Class LIST_TC_SINDAN_KAN
     End Function
 
     ''' <summary>
-    ''' Empty TestCd and SubjectCd or KantenCd of -1 act as wildcards. Hyoka has no wildcard and
-    ''' must equal the search value exactly, so FindList, which sets it to String.Empty, matches
-    ''' only entries with an empty Hyoka.
+    ''' Empty TestCd or Hyoka and SubjectCd or KantenCd of -1 act as wildcards, so FindList, which
+    ''' sets Hyoka to String.Empty, matches every mark.
     ''' </summary>
     Private Function Find(ByVal x As TC_SINDAN_KAN) As Boolean
         Try
@@ -182,7 +181,7 @@ Public Class LIST_TC_SINDAN_KAN
             If (x.TestCd <> _FindStructure.TestCd AndAlso Not String.IsNullOrEmpty(_FindStructure.TestCd)) Then Return False
             If (x.SubjectCd <> _FindStructure.SubjectCd AndAlso _FindStructure.SubjectCd <> -1) Then Return False
             If (x.KantenCd <> _FindStructure.KantenCd AndAlso _FindStructure.KantenCd <> -1) Then Return False
-            If (x.Hyoka <> _FindStructure.Hyoka) Then Return False
+            If (x.Hyoka <> _FindStructure.Hyoka AndAlso Not String.IsNullOrEmpty(_FindStructure.Hyoka)) Then Return False
 
 
             Return True

@@ -853,7 +853,11 @@ Public Class LIST_TC_TANGEN
       MiniTangenCd = "31" & G_Nen.ToString & prmSubjectCd.ToString & prmGaki.ToString & "999999"
     End If
 
+    ' Find skips mini-test units unless MiniTestMode is True, as in PickupMiniTest.
+    Dim MiniTestBackup As Boolean = MiniTestMode
+    MiniTestMode = True
     Dim dat As TC_TANGEN = FindData(prmGaki, prmSubjectCd, MiniTangenCd)
+    MiniTestMode = MiniTestBackup
 
     ' A unit that already has this code is returned as it is.
     If Not String.IsNullOrEmpty(dat.TangenCd) Then

@@ -58,9 +58,11 @@ Namespace ComLib.DB
         ''' <summary>Runs a SELECT whose values are bound to @p0, @p1, … in order.</summary>
         Public Function Fill(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
             Using cmd As SqliteCommand = NewCommand(sql, values)
-                Using reader As SqliteDataReader = cmd.ExecuteReader()
+                ' An adapter, not DataTable.Load: Load takes the tables' keys from the schema and
+                ' merges the rows of a join that repeat a key (e.g. one teacher's several grades).
+                Using da As New SqliteDataAdapter(cmd)
                     Dim dt As New DataTable
-                    dt.Load(reader)
+                    da.Fill(dt)
                     Return dt
                 End Using
             End Using
