@@ -28,72 +28,24 @@ Namespace ComTangen
         ''' menu, so menuNo selects nothing.
         ''' </summary>
         Public Sub New(ByVal db As ComLib.DB.clsDB, ByVal nen As Integer, ByVal menuNo As ComShare.CS.clsCst.メニューNO)
-            _L_FX_TEST = New LIST_FX_TEST(db, nen)
-            _L_FX_PAGE = New LIST_FX_PAGE(db)
-            _L_FX_TANGEN = New LIST_FX_TANGEN(db)
-            _L_FX_MEATE = New LIST_FX_MEATE(db)
-            _L_FX_KANTEN = New LIST_FX_KANTEN(db)
-            _L_FX_KYOKASHO = New LIST_FX_KYOKASHO_TANGEN(db, nen)
-            _L_FX_SINDAN_KAN_ID = New LIST_FX_SINDAN_KAN_ID(db)
-            _L_FX_SINDAN_KAN_COMENT = New LIST_FX_SINDAN_KAN_COMENT(db)
+            L_FX_TEST = New LIST_FX_TEST(db, nen)
+            L_FX_PAGE = New LIST_FX_PAGE(db)
+            L_FX_TANGEN = New LIST_FX_TANGEN(db)
+            L_FX_MEATE = New LIST_FX_MEATE(db)
+            L_FX_KANTEN = New LIST_FX_KANTEN(db)
+            L_FX_KYOKASHO = New LIST_FX_KYOKASHO_TANGEN(db, nen)
+            L_FX_SINDAN_KAN_ID = New LIST_FX_SINDAN_KAN_ID(db)
+            L_FX_SINDAN_KAN_COMENT = New LIST_FX_SINDAN_KAN_COMENT(db)
         End Sub
 
-        Private _L_FX_TEST As LIST_FX_TEST
-        Private _L_FX_PAGE As LIST_FX_PAGE
-        Private _L_FX_TANGEN As LIST_FX_TANGEN
-        Private _L_FX_MEATE As LIST_FX_MEATE
-        Private _L_FX_KANTEN As LIST_FX_KANTEN
-        Private _L_FX_KYOKASHO As LIST_FX_KYOKASHO_TANGEN
-        Private _L_FX_SINDAN_KAN_ID As LIST_FX_SINDAN_KAN_ID
-        Private _L_FX_SINDAN_KAN_COMENT As LIST_FX_SINDAN_KAN_COMENT
-
         Public ReadOnly Property L_FX_TEST As LIST_FX_TEST
-            Get
-                Return _L_FX_TEST
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_PAGE As LIST_FX_PAGE
-            Get
-                Return _L_FX_PAGE
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_TANGEN As LIST_FX_TANGEN
-            Get
-                Return _L_FX_TANGEN
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_MEATE As LIST_FX_MEATE
-            Get
-                Return _L_FX_MEATE
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_KANTEN As LIST_FX_KANTEN
-            Get
-                Return _L_FX_KANTEN
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_KYOKASHO As LIST_FX_KYOKASHO_TANGEN
-            Get
-                Return _L_FX_KYOKASHO
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_SINDAN_KAN_ID As LIST_FX_SINDAN_KAN_ID
-            Get
-                Return _L_FX_SINDAN_KAN_ID
-            End Get
-        End Property
-
         Public ReadOnly Property L_FX_SINDAN_KAN_COMENT As LIST_FX_SINDAN_KAN_COMENT
-            Get
-                Return _L_FX_SINDAN_KAN_COMENT
-            End Get
-        End Property
     End Class
 
 #Region "Tests and pages"
