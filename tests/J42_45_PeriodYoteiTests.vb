@@ -210,8 +210,14 @@ Public Class J42_45_PeriodYoteiTests
     Public Sub J44_EmptyZenkoListIsSeededWithTheDefaultHolidays()
         Dim sy As New ComSys.SY
         sy.L_SY_DEFAULT_SAIJITSU.LIST.Add(New ComSys.SY_DEFAULT_SAIJITSU With {.SaijitsuDate = #5/3/2024#, .Yotei = "憲法記念日"})
+        Dim old As ComSys.SY = ComDB.DBGlobal.G_SY
         ComDB.DBGlobal.G_SY = sy
-        Dim y As New LIST_TC_YOTEI(T.Db, "ZENKO")
+        Dim y As LIST_TC_YOTEI
+        Try
+            y = New LIST_TC_YOTEI(T.Db, "ZENKO")
+        Finally
+            ComDB.DBGlobal.G_SY = old
+        End Try
         Assert.Equal(2, y.LIST.Count)
         Assert.Equal("憲法記念日", y.FindData("20240503").Yotei)
         Assert.True(y.FindData("20240503").IsHoliday())
