@@ -94,6 +94,11 @@ Public Class J17_24_TangenTests
         syo.updateM_TANGEN_SYO()
         Assert.Equal("1|8", String.Join("|", T.Db.Fill("SELECT COUNT(*), MAX(Haiten) FROM M_TANGEN_SYO").Rows(0).ItemArray))
 
+        ' A held unit (Gaki 0) has its sub-questions deleted with the checked terms.
+        SeedUnit("UH", 0, CInt(ComShare.CS.clsCst.単元区分.ティーチャー小単元), 1)
+        syo.SetData(New TC_TANGEN_SYO With {.TeacherId = "T1", .Nen = 3, .Gaki = 0, .SubjectCd = 3, .TangenCd = "UH", .RenNo = 1, .PKantenCd = 11, .CKantenCd = 1, .Haiten = 4})
+        syo.updateM_TANGEN_SYO()
+
         Dim again As New LIST_TC_TANGEN_SYO(T.Db, "T1", 3)
         again.SetDeleteFlag({True, False, False}, 3)
         again.updateM_TANGEN_SYO()
