@@ -97,6 +97,10 @@ Public Class J34_41_BunreiHyoteiTests
         Assert.Equal("◎", tcn.L_TC_AYUMI_YOBI.LIST(0).KigoZ)
         Assert.Equal(1, tcn.L_TC_AYUMI_YOBI.LIST(0)(2))
         Assert.Equal("よい", tcn.L_TC_AYUMI_HYOKANEN.LIST(0).Hyoka1)
+        Dim yobi As TC_AYUMI_YOBI = tcn.L_TC_AYUMI_YOBI.LIST(0)
+        yobi.DelFlg = 1
+        yobi.updateM_AYUMI_YOBI(T.Db)
+        Assert.Equal(0L, CLng(T.Scalar("SELECT COUNT(*) FROM M_AYUMI_YOBI")))
 
         ' Four evaluation stages for grade 3, term 1 turn the report-card auto-rating off.
         T.Exec("INSERT INTO M_PRINT_DEFAULT (TeacherId, Nendo, Title, S01, S02) VALUES ('T1', 2024, 'F_KantenSettei31', '4', '3')")
