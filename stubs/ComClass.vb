@@ -13,26 +13,15 @@ Namespace ComClass
     ''' </summary>
     Public Class CL
         Public Sub New(ByVal jisuu As LIST_JD_JISUU, ByVal msubject As LIST_JD_MSUBJECT)
-            _L_JD_JISUU = jisuu
-            _L_JD_MSUBJECT = msubject
+            L_JD_JISUU = jisuu
+            L_JD_MSUBJECT = msubject
         End Sub
-
-        Private _L_JD_JISUU As LIST_JD_JISUU
-        Private _L_JD_MSUBJECT As LIST_JD_MSUBJECT
 
         ''' <summary>Lesson hours of the class.</summary>
         Public ReadOnly Property L_JD_JISUU As LIST_JD_JISUU
-            Get
-                Return _L_JD_JISUU
-            End Get
-        End Property
 
         ''' <summary>Subjects of the class.</summary>
         Public ReadOnly Property L_JD_MSUBJECT As LIST_JD_MSUBJECT
-            Get
-                Return _L_JD_MSUBJECT
-            End Get
-        End Property
     End Class
 
 #Region "Lesson hours"
