@@ -603,15 +603,16 @@ Public Class LIST_TC_KANTEN
 
     ''' <summary>
     ''' Adds prmDAT, or overwrites the matching cached row. Gaki is set to -1, so a row matches
-    ''' on SubjectCd, TangenCd and Nyujun alone, and only the first matching group is searched.
+    ''' on its TeacherId, Nen, SubjectCd, TangenCd and Nyujun, and only the first matching group
+    ''' is searched.
     ''' Added rows get AddFlg 1 for updateM_KANTEN.
     ''' </summary>
     Public Sub SetData(ByVal prmDAT As TC_KANTEN)
         '========================================
         ' KEYが存在するか確認
         '========================================
-        _FindStructure.TeacherId = String.Empty
-        _FindStructure.Nen = -1
+        _FindStructure.TeacherId = prmDAT.TeacherId
+        _FindStructure.Nen = prmDAT.Nen
         _FindStructure.PKantenCd = -1
         _FindStructure.CKantenCd = -1
         _FindStructure.Gaki = -1

@@ -292,15 +292,16 @@ Public Class LIST_TC_SAIYO
 #Region "セットデータ"
 
     ''' <summary>
-    ''' データセット(採用)
+    ''' データセット(採用): matches on the row's TeacherId, Nen, Gaki and SubjectCd; an empty
+    ''' TeacherId or -1 in the row matches any.
     ''' </summary>
     ''' <param name="prmDAT"></param>
     ''' <remarks></remarks>
     Public Sub SetData(prmDAT As TC_SAIYO)
 
         With _FindStructure
-            .TeacherId = String.Empty
-            .Nen = -1
+            .TeacherId = prmDAT.TeacherId
+            .Nen = prmDAT.Nen
             .Gaki = prmDAT.Gaki
             .SubjectCd = prmDAT.SubjectCd
 
@@ -317,15 +318,15 @@ Public Class LIST_TC_SAIYO
     End Sub
 
     ''' <summary>
-    ''' データセット(補助簿)
+    ''' データセット(補助簿): matches as SetData does.
     ''' </summary>
     ''' <param name="prmDAT"></param>
     ''' <remarks></remarks>
     Public Sub SetDataHojobo(prmDAT As TC_SAIYO, prmNyuuryokuKbn As Boolean, prmOmomi As Boolean)
 
         With _FindStructure
-            .TeacherId = String.Empty
-            .Nen = -1
+            .TeacherId = prmDAT.TeacherId
+            .Nen = prmDAT.Nen
             .Gaki = prmDAT.Gaki
             .SubjectCd = prmDAT.SubjectCd
 

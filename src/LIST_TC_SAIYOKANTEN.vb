@@ -273,12 +273,12 @@ Public Class LIST_TC_SAIYOKANTEN
     End Sub
 
     ''' <summary>
-    ''' Matches on Gaki, SubjectCd, TestKbn and KantenCd; TeacherId and Nen are wildcards. The
-    ''' flags choose which value pairs are copied, and DelFlg is always copied.
+    ''' Matches on all six keys, as SetData does. The flags choose which value pairs are copied,
+    ''' and DelFlg is always copied.
     ''' </summary>
     Public Sub SetData(ByVal prmDAT As TC_SAIYOKANTEN, ByVal prmHyokaKijun As Boolean, ByVal prmOmomi As Boolean)
-        _FindStructure.TeacherId = String.Empty
-        _FindStructure.Nen = -1
+        _FindStructure.TeacherId = prmDAT.TeacherId
+        _FindStructure.Nen = prmDAT.Nen
         _FindStructure.Gaki = prmDAT.Gaki
         _FindStructure.SubjectCd = prmDAT.SubjectCd
         _FindStructure.TestKbn = prmDAT.TestKbn

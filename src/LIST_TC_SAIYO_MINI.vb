@@ -235,7 +235,8 @@ Public Class LIST_TC_SAIYO_MINI
 #Region "セットデータ"
 
     ''' <summary>
-    ''' データセット(採用)
+    ''' データセット(採用): matches on the row's Gaki, MiniKbn and SubjectCd; -1 in the row matches
+    ''' any.
     ''' </summary>
     ''' <param name="prmDAT"></param>
     ''' <remarks></remarks>
@@ -243,6 +244,7 @@ Public Class LIST_TC_SAIYO_MINI
 
         With _FindStructure
             .Gaki = prmDAT.Gaki
+            .MiniKbn = prmDAT.MiniKbn
             .SubjectCd = prmDAT.SubjectCd
 
             Dim lst As List(Of TC_SAIYO_MINI) = LIST.FindAll(AddressOf Find)

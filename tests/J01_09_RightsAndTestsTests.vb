@@ -154,6 +154,21 @@ Public Class J01_09_RightsAndTestsTests
         Assert.Equal("20 10/8", T.Scalar("SELECT Haiten || ' ' || HyokaA || '/' || HyokaB FROM M_KANTEN WHERE TangenCd = 'K3'"))
     End Sub
 
+    <Fact>
+    Public Sub J09_EachGradeGetsItsOwnTerm2Test()
+        J01Seed.Yamada(T)   ' classes in grades 3 and 5
+        For Each r In {(3, "A"), (5, "E")}
+            T.Exec("INSERT INTO M_SAIYO (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestCd, IchiritsuFlg, PHanFlg, POmomiFlg, POmomiRitsu, NyuryokuKbn) VALUES ('T1', 2024, @p0, 1, 3, @p1, 0, 0, 0, 0, 1)", r.Item1, r.Item2 & "1")
+            For g As Integer = 1 To 2
+                Fix("INSERT INTO FX_TEST VALUES (2024, @p0, @p1, @p2, 3, '01', 3, 'A', 'J1')", r.Item2 & g, r.Item1, g)
+            Next
+            FixUnit(r.Item2 & "2", "U" & r.Item1, 1, {11, 1, 1, 13})
+        Next
+        Dim tc As New TC(T.Db, J01Seed.Sy(), "T1")
+        tc.AutoCreateTestData(T.Db, tc.SY, New TCN(メニューNO.単元修正, T.Db, tc.SY, tc, "T1", -1, False, False))
+        Assert.Equal("3|A2,5|E2", T.Scalar("SELECT group_concat(x) FROM (SELECT Nen || '|' || TestCd AS x FROM M_SAIYO WHERE Gaki = 2 ORDER BY Nen)"))
+    End Sub
+
     Private Function Counts() As String
         Return String.Join(",", {"M_SAIYO", "M_TANGEN", "M_KANTEN", "M_TANGEN_HOJO", "M_SINDAN_KAN"}.Select(Function(tb) T.Scalar("SELECT COUNT(*) FROM " & tb).ToString))
     End Function

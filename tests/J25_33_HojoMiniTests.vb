@@ -147,6 +147,17 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
+    Public Sub J26_SetDataMatchesTheRowsMiniKind()
+        SeedMini(3, {10}, {11011})
+        Dim L As LIST_TC_SAIYO_MINI = NewTcn(clsCst.メニューNO.単元修正).L_TC_SAIYO_MINI
+        L.SetData(New TC_SAIYO_MINI With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .MiniKbn = 1, .SubjectCd = 3, .HaneiRitsu = 30})
+        L.FindList(1)
+        L.SetData(New TC_SAIYO_MINI With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .MiniKbn = 2, .SubjectCd = 3, .HaneiRitsu = 40})
+        L.updateM_SAIYO_MINI()
+        Assert.Equal("1|30,2|40", T.Scalar("SELECT group_concat(x) FROM (SELECT MiniKbn || '|' || HaneiRitsu AS x FROM M_SAIYO_MINI ORDER BY MiniKbn)"))
+    End Sub
+
+    <Fact>
     Public Sub J26_SetOmomiRituOnATcnWithoutTcThrows()
         SeedMini(3, {10}, {11011})
         ComDB.DBGlobal.G_SY = Sy
