@@ -70,7 +70,7 @@ Public Class TC_PERIOD
         End If
 
         Dim intdays As Integer = 0
-        Do While Fymd < Tymd
+        Do While Fymd <= Tymd
             Dim strYMD As String = Fymd.ToString("yyyyMMdd")
             Dim D_TC_YOTEI As TC_YOTEI = L_TC_YOTEI.FindData(strYMD)
 

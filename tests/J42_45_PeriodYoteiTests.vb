@@ -125,7 +125,7 @@ Public Class J42_45_PeriodYoteiTests
         Assert.Equal(#1/7/2025#, weeks.FindWeek(3, "20250106").FromDate)
 
         Dim yotei As New LIST_TC_YOTEI(T.Db, "T1")
-        Assert.Equal(22, ThreeTerms().日数取得(1, "202405", yotei))
+        Assert.Equal(23, ThreeTerms().日数取得(1, "202405", yotei))
         Assert.Equal(29, TC_PERIOD.GetDaysInMonth("202402"))
         Assert.Equal(#3/25/2025#, TC_PERIOD.YYYYMMDDToDate("20250325"))
     End Sub
@@ -159,15 +159,21 @@ Public Class J42_45_PeriodYoteiTests
         AddYotei("T1", "20240510", 0, "開校記念日", 1)   ' a Friday off
         AddYotei("T1", "20240518", 0, "授業参観", 0)     ' a Saturday school day
         Dim yotei As New LIST_TC_YOTEI(T.Db, "T1")
-        Assert.Equal(22, ThreeTerms().日数取得(1, "202405", yotei))
+        Assert.Equal(23, ThreeTerms().日数取得(1, "202405", yotei))
         Assert.Equal(0, ThreeTerms().日数取得(1, "202408", yotei))     ' after the term
         Assert.Equal(0, ThreeTerms().日数取得(2, "202405", yotei))     ' before the term
-        Assert.Equal(14, ThreeTerms().日数取得(1, "202407", yotei))    ' 1–18 July, the 19th not reached
 
         ' Gakisei 0 leaves out the days of Period3 and Period4.
         Dim two As New TC_PERIOD With {.Gakisei = 0, .Period1F = "20240401", .Period1T = "20240930",
             .Period3F = "20240513", .Period3T = "20240517", .Period4F = "20240520", .Period4T = "20240520"}
-        Assert.Equal(16, two.日数取得(1, "202405", yotei))
+        Assert.Equal(17, two.日数取得(1, "202405", yotei))
+    End Sub
+
+    <Fact>
+    Public Sub J43_TheTermsLastDayIsCounted()
+        Dim p As TC_PERIOD = ThreeTerms()
+        p.Period1F = "20240408"
+        Assert.Equal(15, p.日数取得(1, "202407", New LIST_TC_YOTEI(T.Db, "T1")))   ' 1–19 July
     End Sub
 
     <Fact>
