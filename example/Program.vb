@@ -57,7 +57,11 @@ Module Program
                 sy.L_SY_SUBJECT.LIST.Add(New ComSys.SY_SUBJECT With {.SubjectCd = s.Item1, .SubjectNm = s.Item2, .TestFlg = True})
             Next
 
-            ' Log in, then load the unit-editing menu for grade 3.
+            ' The process-wide SY and connection, which the library reads directly; the program
+            ' that uses it sets them at log-in, next to the clsGlobal values. Then log in, and
+            ' load the unit-editing menu for grade 3.
+            ComDB.DBGlobal.G_SY = sy
+            ComDB.DBGlobal.G_DB = db
             Dim tc As New TC(db, sy, "T1")
             Dim tcn As New TCN(メニューNO.単元修正, db, sy, tc, "T1", 3, False, False)
 
