@@ -1,6 +1,6 @@
 ' Stands in for the maker's ComClass assembly (class-level data: the class's lesson hours,
 ' subjects, pupils and daily attendance), which can't be had. Members are the ones ComTeacher
-' calls (shared/gaps-external.md, "ComClass", findings F8/F9).
+' calls.
 ' LIST_JD_JISUU is built by ComTeacher itself and loads its rows from the stub's own table
 ' JD_JISUU (stubs/StubSchema.sql). Every other list is handed to ComTeacher by its caller, who
 ' fills the list's LIST; every lookup below works on those rows.

@@ -1,7 +1,6 @@
 ' Stands in for the maker's ComSys assembly (the system master cache SY, its lists and rows),
 ' which can't be had. SY holds only the rows its caller puts into the lists; every lookup below
-' works on those rows. Members are the ones ComTeacher calls (shared/gaps-external.md,
-' "ComSys.SY", "ComSys.LIST_SY_*", "ComSys entity classes").
+' works on those rows. Members are the ones ComTeacher calls.
 ' Properties marked "(stub)" are not read by ComTeacher: they hold the fact a lookup filters on
 ' (term system, grade, test use, attitude, kind), which the real master kept in a form not
 ' visible from ComTeacher.

@@ -1,6 +1,5 @@
 ' Stands in for the maker's ComTangen assembly (the fixed catalogue of tests, test pages, units,
-' goals, viewpoints and textbook units), which can't be had. Members are the ones ComTeacher calls
-' (shared/gaps-external.md, "ComTangen", findings F8/F9).
+' goals, viewpoints and textbook units), which can't be had. Members are the ones ComTeacher calls.
 ' The catalogue lives in the file ComShare.GL.Path.P_FixPass; its tables are the stub's own
 ' (stubs/FixSchema.sql, one table per list, named after the row class). Each list reads its
 ' table through the clsDB it is given and holds the rows; every lookup below works on them, so

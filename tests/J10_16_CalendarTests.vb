@@ -23,7 +23,7 @@ Public Class J10_16_CalendarTests
         T.Dispose()
     End Sub
 
-    ''' <summary>jobs.md J14 periods: three terms (M_PERIOD Gakisei 1), teacher on the three-term
+    ''' <summary>J14 periods: three terms (M_PERIOD Gakisei 1), teacher on the three-term
     ''' system; loads the menu that reads M_PERIOD and M_PERIOD_WEEK.</summary>
     Private Function Load(Optional seedPeriod As Boolean = True) As TCN
         If seedPeriod Then

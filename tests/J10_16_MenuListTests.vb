@@ -61,7 +61,7 @@ Public Class J10_16_MenuListTests
 
     <Fact>
     Public Sub UnitOfUnknownTermIsHeldInMemory()
-        ' jobs.md J10 exercise: a two-term teacher with a unit of term 3.
+        ' J10 exercise: a two-term teacher with a unit of term 3.
         Dim sy As ComSys.SY = Nothing
         Dim tc As TC = MakeTc(T, 1, sy)
         T.Exec("INSERT INTO M_TANGEN (TeacherId, Nendo, Nen, Gaki, SubjectCd, TangenCd, TangenNm, TangenKbn, HoryuFlg) VALUES ('T1',2024,3,3,3,'U1','たし算',1,0)")
