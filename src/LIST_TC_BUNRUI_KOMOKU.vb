@@ -243,11 +243,10 @@ Public Class LIST_TC_BUNRUI_KOMOKU
 
     ''' <summary>
     ''' An empty list takes LST's ten items by reference and stamps them with the logged-in
-    ''' teacher, which changes them in LST too. The empty check counts every grade, not just
-    ''' prmNen.
+    ''' teacher, which changes them in LST too. The empty check looks only at prmNen.
     ''' </summary>
     Public Sub OverWrite(LST As LIST_TC_BUNRUI_KOMOKU, prmNen As Integer)
-        If Count = 0 Then
+        If Not HasData(prmNen) Then
             For id As Integer = 1 To 10
                 Dim item As TC_BUNRUI_KOMOKU = LST.Pickup(prmNen, id)
                 item.TeacherId = ComShare.GL.clsGlobal.G_TeacherId
