@@ -237,13 +237,14 @@ Public Class LIST_TC_DOTOKU_HOJOBO
             End If
         Next Index
 
-        ' This swap sort puts the remaining entries back in ascending SortNo order, the same
-        ' order the load query uses. The cost grows with the square of the count.
+        ' This swap sort puts the remaining entries back in ascending SortNo then RenNo order,
+        ' the same order the load query uses. The cost grows with the square of the count.
         For i As Integer = 0 To LIST.Count - 1
             For j = i + 1 To LIST.Count - 1
                 Dim dat1 As TC_DOTOKU_HOJOBO = LIST(i)
                 Dim dat2 As TC_DOTOKU_HOJOBO = LIST(j)
-                If dat1.SortNo > dat2.SortNo Then
+                If dat1.SortNo > dat2.SortNo _
+                OrElse (dat1.SortNo = dat2.SortNo AndAlso dat1.RenNo > dat2.RenNo) Then
                     LIST(i) = dat2
                     LIST(j) = dat1
                 End If
