@@ -34,8 +34,7 @@ Public Class LIST_TC_DOTOKU_SAIYO
 
     Private _DB As clsDB
     ''' <summary>
-    ''' Holds the values Find compares against. FindList and FindData set them; SetData reuses
-    ''' whatever was set last.
+    ''' Holds the values Find compares against. FindList, FindData and SetData set them.
     ''' </summary>
     Private _FindStructure As New FindStructure
     Private _Nendo As Integer
@@ -230,8 +229,9 @@ Public Class LIST_TC_DOTOKU_SAIYO
     ''' <remarks></remarks>
     Public Sub SetData(ByVal prmDAT As TC_DOTOKU_SAIYO)
 
-        ' Uses the search values last stored in _FindStructure. When they are wildcards, any
-        ' existing entry matches and the first one is updated.
+        ' Searches by the teacher and grade of prmDAT. The first matching entry is updated.
+        _FindStructure.TeacherId = prmDAT.TeacherId
+        _FindStructure.Nen = prmDAT.Nen
         Dim PickupList As List(Of TC_DOTOKU_SAIYO) = LIST.FindAll(AddressOf Find)
         If PickupList.Count = 0 Then
             ' Only when nothing matches is prmDAT flagged with AddFlg = 1 and appended.
