@@ -314,6 +314,7 @@ Public Class LIST_TC_GAKUSYU_YOSU_KOUMU
 
         _FindStructure.Gaki = prmDAT.Gaki
         _FindStructure.SubjectCd = prmDAT.SubjectCd
+        _FindStructure.KantenCd = prmDAT.KantenCd
 
         Dim resultList As List(Of TC_GAKUSYU_YOSU_SAVE) = LIST.FindAll(AddressOf Find)
 
@@ -1469,6 +1470,8 @@ Public Class LIST_TC_GAKUSYU_YOSU_KOUMU
                 Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.SubjectCd = PRE_GAKI.SubjectCd ")
                 Sql.AppendLine("         AND ")
                 Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.KantenCd = PRE_GAKI.KantenCd ")
+                Sql.AppendLine("         AND ")
+                Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.RyoikiCd = PRE_GAKI.RyoikiCd ")
                 Sql.AppendLine("     )")
                 Sql.AppendLine("     ,Komoku = (")
                 Sql.AppendLine("         SELECT ")
@@ -1487,6 +1490,8 @@ Public Class LIST_TC_GAKUSYU_YOSU_KOUMU
                 Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.SubjectCd = PRE_GAKI.SubjectCd ")
                 Sql.AppendLine("         AND ")
                 Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.KantenCd = PRE_GAKI.KantenCd ")
+                Sql.AppendLine("         AND ")
+                Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.RyoikiCd = PRE_GAKI.RyoikiCd ")
                 Sql.AppendLine("     )")
                 Sql.AppendLine(" WHERE ")
                 Sql.AppendLine("     0 = 0 ")
@@ -1614,6 +1619,8 @@ Public Class LIST_TC_GAKUSYU_YOSU_KOUMU
             Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.SubjectCd = S_GAKUSYU_YOSU_DEFAULT.SubjectCd ")
             Sql.AppendLine("         AND ")
             Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.KantenCd = S_GAKUSYU_YOSU_DEFAULT.KantenCd ")
+            Sql.AppendLine("         AND ")
+            Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.RyoikiCd = S_GAKUSYU_YOSU_DEFAULT.RyoikiCd ")
             Sql.AppendLine("     )")
             Sql.AppendLine("     ,KyokaSort = (")
             Sql.AppendLine("         SELECT ")
@@ -1630,6 +1637,8 @@ Public Class LIST_TC_GAKUSYU_YOSU_KOUMU
             Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.SubjectCd = S_GAKUSYU_YOSU_DEFAULT.SubjectCd ")
             Sql.AppendLine("         AND ")
             Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.KantenCd = S_GAKUSYU_YOSU_DEFAULT.KantenCd ")
+            Sql.AppendLine("         AND ")
+            Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.RyoikiCd = S_GAKUSYU_YOSU_DEFAULT.RyoikiCd ")
             Sql.AppendLine("     )")
             Sql.AppendLine("     ,KantenSort = (")
             Sql.AppendLine("         SELECT ")
@@ -1646,6 +1655,8 @@ Public Class LIST_TC_GAKUSYU_YOSU_KOUMU
             Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.SubjectCd = S_GAKUSYU_YOSU_DEFAULT.SubjectCd ")
             Sql.AppendLine("         AND ")
             Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.KantenCd = S_GAKUSYU_YOSU_DEFAULT.KantenCd ")
+            Sql.AppendLine("         AND ")
+            Sql.AppendLine("             M_GAKUSYU_YOSU_SAVE.RyoikiCd = S_GAKUSYU_YOSU_DEFAULT.RyoikiCd ")
             Sql.AppendLine("     )")
             Sql.AppendLine(" WHERE ")
             Sql.AppendLine("     0 = 0 ")
