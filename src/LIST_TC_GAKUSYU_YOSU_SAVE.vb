@@ -582,6 +582,7 @@ Public Class LIST_TC_GAKUSYU_YOSU_SAVE
 
     Public Sub LoadData(ByVal DB As ComLib.DB.clsDB, strSyoshikiMei As String, prmJoinDefault As Boolean)
         LIST.Clear()
+        POSITON_MAP.Clear()
 
         Try
             Dim SQL As New StringBuilder
