@@ -393,12 +393,13 @@ Public Class LIST_TC_GAKUSYU_YOSU_SUBJECT_SAVE
     Public Sub CopyPreviousGaki(prmNen As Integer, prmGaki As Integer)
         ' FindListEx returns its own list before the loop starts. The FindData call inside can
         ' therefore reset the search criteria without disturbing the iteration. When the previous
-        ' term has no row, FindData returns a new blank object and its SubjectNm overwrites the
-        ' current name. One example is prmGaki = 1, which looks up Gaki 0.
+        ' term has no row, FindData returns a new blank object with Nen -1 and the current name is
+        ' kept.
+        ' One example is prmGaki = 1, which looks up Gaki 0.
         For Each dat As TC_GAKUSYU_YOSU_SUBJECT_SAVE In FindListEx(prmNen, prmGaki)
             '現在の学期より前の学期を取得
             Dim BackDat As TC_GAKUSYU_YOSU_SUBJECT_SAVE = FindData(prmNen, prmGaki - 1, dat.SubjectCd)
-            dat.SubjectNm = BackDat.SubjectNm
+            If BackDat.Nen <> -1 Then dat.SubjectNm = BackDat.SubjectNm
         Next
     End Sub
 
