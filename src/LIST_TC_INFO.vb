@@ -489,6 +489,7 @@ Public Class LIST_TC_INFO
                 SQL.AppendLine("     ,ClassIdSbn = " & clsUtil.gfncNullCnvInt(prmDAT.ClassIdSbn.ToString()))
                 SQL.AppendLine("     ,JidoIdSbn = " & clsUtil.gfncNullCnvInt(prmDAT.JidoIdSbn.ToString()))
             End If
+            SQL.AppendLine("     ,LockFlg = " & clsUtil.gfncNullCnvInt(prmDAT.LockFlg.ToString()))
             SQL.AppendLine("     ,NGaki = " & clsUtil.gfncNullCnvInt(prmDAT.NGaki.ToString()))
             SQL.AppendLine("     ,F1 = " & clsUtil.gfncNullCnvInt(prmDAT.F1.ToString()))
             SQL.AppendLine("     ,T1 = " & clsUtil.gfncNullCnvInt(prmDAT.T1.ToString()))
