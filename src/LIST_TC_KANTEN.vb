@@ -548,6 +548,7 @@ Public Class LIST_TC_KANTEN
                                                                   Where row.TangenCd = A.TangenCd
                                                                   Where row.Nyujun <> A.Nyujun
                                                                   ).ToList
+                        Dim R As TC_KANTEN = A
                         If L_TC_KANTEN3.Count > 0 Then
                             '集約が必要となる
                             '最初の項目を設定する
@@ -579,17 +580,17 @@ Public Class LIST_TC_KANTEN
                                 HyokaAEx = HaitenEx * v_TC_SAIYOKANTEN.RitsuA / 100
                                 HyokaBEx = HaitenEx * v_TC_SAIYOKANTEN.RitsuB / 100
                             End If
-                            ' These assignments change the record held in KEY itself, because
-                            ' FindList returns the stored objects, not copies. A second call
-                            ' therefore starts from the Haiten already summed by the first.
-                            A.Haiten = Haiten
-                            A.HyokaA = v_Haiten
-                            A.HyokaB = v_HaitenEx
-                            A.HaitenEx = HaitenEx
-                            A.HyokaAEx = HyokaAEx
-                            A.HyokaBEx = HyokaBEx
+                            ' The totals are written to a copy, so the record held in KEY keeps
+                            ' its own Haiten and later calls start from the stored values.
+                            R = A.Clone()
+                            R.Haiten = Haiten
+                            R.HyokaA = v_Haiten
+                            R.HyokaB = v_HaitenEx
+                            R.HaitenEx = HaitenEx
+                            R.HyokaAEx = HyokaAEx
+                            R.HyokaBEx = HyokaBEx
                         End If
-                        L_TC_KANTEN2.Add(A)
+                        L_TC_KANTEN2.Add(R)
                     End If
                 End If
             Next

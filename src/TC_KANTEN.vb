@@ -104,6 +104,13 @@ Public Class TC_KANTEN
 
 
     ''' <summary>
+    ''' Returns a copy of every field, so totals can be set on it without changing this record.
+    ''' </summary>
+    Public Function Clone() As TC_KANTEN
+        Return DirectCast(MemberwiseClone(), TC_KANTEN)
+    End Function
+
+    ''' <summary>
     ''' 他クラスの各プロパティの値をこのクラスのプロパティへコピーします
     ''' </summary>
     ''' <param name="prmDAT">コピー元クラス</param>
