@@ -148,6 +148,8 @@ Public Class LIST_TC_KYOKASHO_DOTOKU_NAIYO_KOMOKU
             .AppendLine("    D_KYOKASHO_DOTOKU_NAIYO_KOMOKU")
             .AppendLine("WHERE")
             .AppendLine("    TeacherId = {0}", "ZENKO")
+            .AppendLine("AND Nen = {0}", prmNen)
+            .AppendLine("AND SubjectSeqNo = {0}", prmZenkoSubjectSeqNo)
             .AppendLine("AND KyoukashoTangenCd IN (")
             .AppendLine("        SELECT")
             .AppendLine("            KyoukashoTangenCd")
@@ -158,6 +160,7 @@ Public Class LIST_TC_KYOKASHO_DOTOKU_NAIYO_KOMOKU
             .AppendLine("        AND Nen = {0}", prmNen)
             .AppendLine("        AND SubjectSeqNo = {0}", prmZenkoSubjectSeqNo)
             .AppendLine("        AND SakujoFlg <> 1")
+            .AppendLine("        AND Nendo = D_KYOKASHO_DOTOKU_NAIYO_KOMOKU.Nendo")
             .AppendLine("    )")
         End With
 
