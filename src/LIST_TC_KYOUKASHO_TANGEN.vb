@@ -198,12 +198,12 @@ Public Class LIST_TC_KYOUKASHO_TANGEN
             End If
 
             ' Rows of "ZENKO" are added one per database row without merging, so their MeateList
-            ' stays empty. For every other teacher, rows that share class, unit code, BunkatuNo
-            ' and SubjectSeqNo are merged into the first item found.
+            ' stays empty. For every other teacher, rows that share teacher, year, grade, class, unit
+            ' code, BunkatuNo and SubjectSeqNo are merged into the first item found.
             If prmTeacherId <> "ZENKO" Then
                 Dim DAT2 As TC_KYOUKASHO_TANGEN
                 '同じ単元のデータが既にあるか
-                DAT2 = FindData(DAT.ClassId, DAT.KyoukashoTangenCd, DAT.BunkatuNo, DAT.SubjectSeqNo)
+                DAT2 = FindMergeData(DAT)
                 If DAT2 Is Nothing Then
                     '新しい単元
                     Add(DAT)
@@ -235,6 +235,16 @@ Public Class LIST_TC_KYOUKASHO_TANGEN
             End If
         Next
     End Sub
+
+    Private Function FindMergeData(ByVal prmDAT As TC_KYOUKASHO_TANGEN) As TC_KYOUKASHO_TANGEN
+        For Each DAT As TC_KYOUKASHO_TANGEN In Me
+            If DAT.TeacherId = prmDAT.TeacherId AndAlso DAT.Nendo = prmDAT.Nendo AndAlso DAT.Nen = prmDAT.Nen AndAlso DAT.ClassId = prmDAT.ClassId AndAlso DAT.KyoukashoTangenCd = prmDAT.KyoukashoTangenCd AndAlso DAT.BunkatuNo = prmDAT.BunkatuNo AndAlso DAT.SubjectSeqNo = prmDAT.SubjectSeqNo Then
+                Return DAT
+            End If
+        Next
+
+        Return Nothing
+    End Function
 
     ''' <summary>
     ''' 検索処理
@@ -1277,7 +1287,7 @@ Public Class LIST_TC_KYOUKASHO_TANGEN
 
         '配列1から学期数まで
         For intGaki As Integer = 1 To Gaki
-            If listTest(intGaki - 1) Is Nothing Then
+            If listTest(intGaki - 1) Is Nothing AndAlso DAT_FX_TEST IsNot Nothing Then
                 Dim DAT As New ComTangen.FX_TEST
                 DAT.JunkyoCd = DAT_FX_TEST.TestCd
                 DAT.Gaki = intGaki
