@@ -204,9 +204,10 @@ Public Class LIST_TC_PERIOD
 
             ' 既存データの削除
             SQL.AppendLine(" DELETE FROM M_PERIOD")
-            ' The delete matches TeacherId only, so it removes this teacher's rows for every
-            ' Nendo. After the insert the teacher has exactly one M_PERIOD row, for G_Nendo.
+            ' The delete matches TeacherId and Nendo, so it removes this teacher's rows for
+            ' G_Nendo only. After the insert the teacher has exactly one M_PERIOD row for G_Nendo.
             SQL.AppendLine(" WHERE TeacherId = " & prmDAT.TeacherId.gfncNullCnvStr)
+            SQL.AppendLine(" AND  Nendo = " & G_Nendo.ToString.gfncNullCnvInt)
 
             ' The delete and the insert run as two separate Execute calls; if the insert
             ' fails, this code does not restore the deleted rows.

@@ -47,7 +47,7 @@ Public Class J42_45_PeriodYoteiTests
         periods.SetData(ThreeTerms())
         periods.updateM_PERIOD(periods.FindData())
         Assert.Equal(1, Count("SELECT COUNT(*) FROM M_PERIOD WHERE TeacherId = 'T1' AND Nendo = 2024"))
-        Assert.Equal(1, Count("SELECT COUNT(*) FROM M_PERIOD"))
+        Assert.Equal(2, Count("SELECT COUNT(*) FROM M_PERIOD"))               ' the 2023 row stays
         Dim p As TC_PERIOD = periods.FindData()
         Assert.Equal("20240826", p.Period2F)
 
