@@ -95,7 +95,7 @@ Partial Public Class LIST_TC_PLANS
             SQL.AppendLine(" SELECT ")
             SQL.AppendLine("      TeacherId ")
             SQL.AppendLine("      ,Nendo ")
-            SQL.AppendLine("      ,CASE GyoujiFlg WHEN 1 THEN 1 WHEN 0 THEN 0 WHEN NULL THEN 1 END AS GyoujiFlg")
+            SQL.AppendLine("      ,CASE WHEN GyoujiFlg = 1 THEN 1 WHEN GyoujiFlg = 0 THEN 0 WHEN GyoujiFlg IS NULL THEN 1 END AS GyoujiFlg")
             SQL.AppendLine("      ,GyoujiNm ")
             SQL.AppendLine("      ,AsaKatudouFlg")
             SQL.AppendLine("      ,AsaKatudouNm ")
