@@ -210,7 +210,7 @@ Public Class LIST_TC_PRINT_DEFAULT
                 sbSQL.AppendLine(" AND ")
                 ' Rows stored under the shared id '0000000000' are loaded together with the
                 ' teacher's own rows. 年間指導計画データ relies on them.
-                sbSQL.AppendLine("     TeacherId = " & ComShare.clsUtil.gfncNullCnvStr(prmTeacherId) & " OR TeacherId = '0000000000'")
+                sbSQL.AppendLine("     (TeacherId = " & ComShare.clsUtil.gfncNullCnvStr(prmTeacherId) & " OR TeacherId = '0000000000')")
             End If
             ' A year of -1 loads every year.
             If prmNendo <> -1 Then
@@ -497,6 +497,10 @@ Public Class LIST_TC_PRINT_DEFAULT
         週案印刷情報.月別単元配当表 = FindData("F_SyuuanPrint3")
 
         Dim 初期化 As Boolean = False
+        Dim 週案印刷有 As Boolean = String.IsNullOrEmpty(週案印刷情報.週案印刷.TeacherId) = False
+        Dim 学級通信有 As Boolean = String.IsNullOrEmpty(週案印刷情報.学級通信.TeacherId) = False
+        Dim 月別単元配当表有 As Boolean = String.IsNullOrEmpty(週案印刷情報.月別単元配当表.TeacherId) = False
+        Dim 週案組名有 As Boolean = String.IsNullOrEmpty(週案印刷情報.週案組名.TeacherId) = False
 
         ' A font size of 0 means the stored settings are treated as never initialised. All four
         ' rows below then fall into their default branches, even when they exist.
@@ -504,8 +508,9 @@ Public Class LIST_TC_PRINT_DEFAULT
             初期化 = True
         End If
 
-        ' When 初期化 is True, a row that was already found is reset to defaults in place and also
-        ' appended to LIST a second time. The same holds for the three blocks below.
+        ' When 初期化 is True, a row that was already found is reset to defaults in place and
+        ' flagged AddFlg = 1, which the row's save turns into an update when the row exists. It
+        ' is added to LIST only when it was not found. The same holds for the three blocks below.
         If String.IsNullOrEmpty(週案印刷情報.週案印刷.TeacherId) = False AndAlso 初期化 = False Then
 
         Else
@@ -580,7 +585,9 @@ Public Class LIST_TC_PRINT_DEFAULT
 
             週案印刷情報.週案印刷.AddFlg = 1
             ' Adding the row to LIST lets updateM_PRINT_DEFAULT save it.
-            LIST.Add(週案印刷情報.週案印刷)
+            If 週案印刷有 = False Then
+                LIST.Add(週案印刷情報.週案印刷)
+            End If
 
         End If
 
@@ -629,7 +636,9 @@ Public Class LIST_TC_PRINT_DEFAULT
             週案印刷情報.通信予備欄２ = False
             週案印刷情報.通信予備欄３ = False
 
-            LIST.Add(週案印刷情報.学級通信)
+            If 学級通信有 = False Then
+                LIST.Add(週案印刷情報.学級通信)
+            End If
 
         End If
 
@@ -645,7 +654,9 @@ Public Class LIST_TC_PRINT_DEFAULT
                 週案印刷情報.月別単元配当表.Value(i) = "1"
             Next
 
-            LIST.Add(週案印刷情報.月別単元配当表)
+            If 月別単元配当表有 = False Then
+                LIST.Add(週案印刷情報.月別単元配当表)
+            End If
 
         End If
 
@@ -658,7 +669,9 @@ Public Class LIST_TC_PRINT_DEFAULT
 
             週案印刷情報.組名 = prmTC.L_TC_CLASS.FindData(prmTC.D_TC_INFO.TeacherId, ComShare.GL.clsGlobal.G_ClassId).Kumi
 
-            LIST.Add(週案印刷情報.週案組名)
+            If 週案組名有 = False Then
+                LIST.Add(週案印刷情報.週案組名)
+            End If
 
         End If
 
@@ -854,7 +867,7 @@ Public Class LIST_TC_PRINT_DEFAULT
     Public Sub 科目設定済フラグ(DB As ComLib.DB.clsDB, TC As TC, intNen As Integer, intFlag As Integer)
 
         ' Only class-type entries of the given grade are flagged. Each flagged entry triggers its
-        ' own write and reload.
+        ' own write.
         For Each row As TC_CLASS In TC.L_TC_CLASS.LIST
             If row.ClassKbn.ToString = ComShare.CS.clsCst.クラス区分.IDクラス.ToID AndAlso row.Nen = intNen Then
                 科目設定済フラグ(DB, row.ClassId, intFlag)
@@ -870,6 +883,7 @@ Public Class LIST_TC_PRINT_DEFAULT
         If String.IsNullOrEmpty(DAT.TeacherId) Then
             DAT.TeacherId = ComShare.GL.clsGlobal.G_TeacherId
             DAT.Title = "KamokuLoadFlag" & "_" & prmClassId
+            LIST.Add(DAT)
         End If
 
         DAT.S01 = intFlag.ToString
@@ -878,8 +892,7 @@ Public Class LIST_TC_PRINT_DEFAULT
         ' updateM_PRINT_DEFAULT.
         DAT.updateM_PRINT_DEFAULT(DB)
 
-        ' The reload lets LIST pick up the row that was just written.
-        Reload(DB)
+        ' A new row is added to LIST above, so it can be found without reloading.
 
     End Sub
 

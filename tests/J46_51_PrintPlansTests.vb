@@ -220,7 +220,7 @@ Public Class J46_51_PrintPlansTests
         Dim tc As TC = NewTc(1)
         Dim pd As LIST_TC_PRINT_DEFAULT = tc.L_TC_PRINT_DEFAULT
         Dim info As TC_週案印刷情報 = pd.週案印刷情報(tc)
-        Assert.Equal(5, pd.LIST.Count)                           ' the found row is appended again
+        Assert.Equal(4, pd.LIST.Count)                           ' the found row is not appended again
         Assert.Equal("山田", info.先生名)
         Assert.Equal(0, info.用紙サイズ１)
         pd.updateM_PRINT_DEFAULT()
