@@ -468,6 +468,8 @@ Public Class LIST_TC_SIDO_CSV
             SQL.AppendLine(" AND ")
             SQL.AppendLine("     TeacherId = " & ComShare.clsUtil.gfncNullCnvStr(TeacherId))
             SQL.AppendLine(" AND ")
+            SQL.AppendLine("     Nendo = " & ComShare.clsUtil.gfncNullCnvInt(ComShare.GL.clsGlobal.G_Nendo.ToString()))
+            SQL.AppendLine(" AND ")
             SQL.AppendLine("     Nen = " & ComShare.clsUtil.gfncNullCnvInt(Nen.ToString()))
 
             Me._DB.Execute(SQL.ToString, False)
@@ -489,7 +491,7 @@ Public Class LIST_TC_SIDO_CSV
                 SQL.AppendLine(" ) VALUES ( ")
                 SQL.AppendLine("      " & ComShare.clsUtil.gfncNullCnvStr(TeacherId))
                 SQL.AppendLine("     ," & ComShare.clsUtil.gfncNullCnvInt(ComShare.GL.clsGlobal.G_Nendo.ToString()))
-                SQL.AppendLine("     ," & ComShare.clsUtil.gfncNullCnvInt(ComShare.GL.clsGlobal.G_Nen.ToString()))
+                SQL.AppendLine("     ," & ComShare.clsUtil.gfncNullCnvInt(Nen.ToString()))
                 SQL.AppendLine("     ," & ComShare.clsUtil.gfncNullCnvInt(tmpItem.DataId.ToString()))
                 ' CsvId and Retsu both take the DataId, so the default column order is the
                 ' catalogue order. CsvKakidasi always starts at 0.
@@ -605,6 +607,8 @@ Public Class LIST_TC_SIDO_CSV
         SQL.AppendLine("     0 = 0 ")
         SQL.AppendLine(" AND ")
         SQL.AppendLine("     TeacherId = " & ComShare.clsUtil.gfncNullCnvStr(ComShare.GL.clsGlobal.G_TeacherId))
+        SQL.AppendLine(" AND ")
+        SQL.AppendLine("     Nendo = " & ComShare.clsUtil.gfncNullCnvInt(ComShare.GL.clsGlobal.G_Nendo.ToString()))
         SQL.AppendLine(" AND ")
         SQL.AppendLine("     Nen = " & ComShare.clsUtil.gfncNullCnvInt(ComShare.GL.clsGlobal.G_Nen.ToString()))
 
