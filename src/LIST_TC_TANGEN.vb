@@ -857,11 +857,11 @@ Public Class LIST_TC_TANGEN
     Dim MiniTestBackup As Boolean = MiniTestMode
     MiniTestMode = True
     Dim dat As TC_TANGEN = FindData(prmGaki, prmSubjectCd, MiniTangenCd)
-    MiniTestMode = MiniTestBackup
 
     ' A unit that already has this code is returned as it is.
     If Not String.IsNullOrEmpty(dat.TangenCd) Then
       '' データ存在時、無視
+      MiniTestMode = MiniTestBackup
       Return dat
     Else
 
@@ -884,6 +884,7 @@ Public Class LIST_TC_TANGEN
     ' SetData adds the unit or updates the existing one, and Sort then moves it into place by
     ' TC_TANGEN's ordering.
     SetData(dat)
+    MiniTestMode = MiniTestBackup
     Sort()
 
     Return dat
