@@ -528,9 +528,22 @@ Public Class LIST_TC_TANGEN_HOJO
             ' Item 1 survives TangenHojoClear for subjects other than 14, so its text and test
             ' flag are updated in place instead of being added.
             If FX_KANTEN_HOJO.RenNo = 1 Then
-                Dim TH As TC_TANGEN_HOJO = FindData(ComShare.GL.clsGlobal.G_SubjectCd, prmTangenCd, -1, 1)
+                Dim TH As TC_TANGEN_HOJO = FindData(prmSubjectCd, prmTangenCd, -1, 1)
                 TH.Komoku = FX_KANTEN_HOJO.Komoku
                 TH.UseTest = FX_KANTEN_HOJO.UseTest
+                If LIST.Exists(Function(x) x Is TH) = False Then
+                    TH.TeacherId = GL.clsGlobal.G_TeacherId
+                    TH.Nen = GL.clsGlobal.G_Nen
+                    TH.SubjectCd = prmSubjectCd
+                    TH.TangenCd = prmTangenCd
+                    TH.PKantenCd = FX_KANTEN_HOJO.PKantenCd
+                    TH.CKantenCd = FX_KANTEN_HOJO.CKantenCd
+                    TH.RenNo = 1
+                    TH.Sort = 1
+                    TH.Gengo = 0
+                    TH.DelFlg = 0
+                    SetData(TH)
+                End If
             Else
                 Dim TH As New TC_TANGEN_HOJO
                 TH.TeacherId = GL.clsGlobal.G_TeacherId
