@@ -330,12 +330,12 @@ Public Class LIST_TC_TOKUGAKU_YOSU_SUBJECT_SAVE
         For Each iData As TC_TOKUGAKU_YOSU_SUBJECT_SAVE In FindListEx(prmNen, prmGaki)
 
             ' For term 1 this looks up term 0. When no row matches, FindData returns a new empty
-            ' record and its SubjectNm is copied as it is.
+            ' record with Nen -1, and the current SubjectNm is kept.
             Dim iDataPrevious As TC_TOKUGAKU_YOSU_SUBJECT_SAVE = FindData(prmNen, prmGaki - 1, iData.SubjectCd)
 
             ' Only SubjectNm is copied; SubjectNmDef and Yobi1 keep this term's values. The rows
             ' are the same objects held in LIST, so LIST changes directly.
-            iData.SubjectNm = iDataPrevious.SubjectNm
+            If iDataPrevious.Nen <> -1 Then iData.SubjectNm = iDataPrevious.SubjectNm
 
         Next
     End Sub
