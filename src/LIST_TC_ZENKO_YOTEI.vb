@@ -30,10 +30,12 @@ Public Class LIST_TC_ZENKO_YOTEI
     ''' <remarks></remarks>
     Public Function IsHoliday(ByVal intNen As Integer) As Boolean
         Dim bolRet As Boolean = False
-        ' Only this grade's own entry is checked, not slot 0. With no entry, Saturday and Sunday
+        ' This grade's own entry is checked first, then slot 0. With neither, Saturday and Sunday
         ' count as holidays.
         If Me(intNen) Is Nothing Then
-            If dt.DayOfWeek = DayOfWeek.Saturday OrElse dt.DayOfWeek = DayOfWeek.Sunday Then
+            If Me(0) Is Nothing = False Then
+                bolRet = (Me(0).KyujitsuFlg = 1)
+            ElseIf dt.DayOfWeek = DayOfWeek.Saturday OrElse dt.DayOfWeek = DayOfWeek.Sunday Then
                 bolRet = True
             Else
                 bolRet = False
@@ -195,7 +197,7 @@ Public Class LIST_TC_ZENKO_YOTEI
             有.KyujitsuFlg = Me(intNen).KyujitsuFlg
         End If
         ' Texts are joined without grade labels, with the all-grades text first.
-        For Each i As Integer In {0, intNen}
+        For Each i As Integer In If(intNen = 0, {0}, {0, intNen})
             If Me(i) Is Nothing Then
                 Continue For
             End If
