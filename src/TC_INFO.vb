@@ -799,6 +799,7 @@ Public Class TC_INFO
             sql.AppendLine("     ,GakoTel = " & clsUtil.gfncNullCnvStr(Me.GakoTel))
             sql.AppendLine("     ,ClassIdSbn = " & clsUtil.gfncNullCnvInt(Me.ClassIdSbn.ToString))
             sql.AppendLine("     ,JidoIdSbn = " & clsUtil.gfncNullCnvInt(Me.JidoIdSbn.ToString))
+            sql.AppendLine("     ,LockFlg = " & clsUtil.gfncNullCnvInt(Me.LockFlg.ToString))
             sql.AppendLine("     ,NGaki = " & clsUtil.gfncNullCnvInt(Me.NGaki.ToString))
             sql.AppendLine("     ,F1 = " & clsUtil.gfncNullCnvInt(Me.F1.ToString))
             sql.AppendLine("     ,T1 = " & clsUtil.gfncNullCnvInt(Me.T1.ToString))
