@@ -55,6 +55,7 @@ Public Class TC_KANTEN_MINI
 #Region "プロパティコピー"
     Public Sub CopyProperty(ByVal prmDAT As TC_KANTEN_MINI)
 
+        If Me.PKantenCd <> prmDAT.PKantenCd OrElse Me.CKantenCd <> prmDAT.CKantenCd Then Me.ModFlg = 1
         Me.PKantenCd = prmDAT.PKantenCd
         Me.CKantenCd = prmDAT.CKantenCd
         Me.Nyujun = prmDAT.Nyujun
