@@ -270,6 +270,8 @@ Public Class TC_MENUOPTION
             sb.AppendLine("     TeacherId = " & ComShare.clsUtil.gfncNullCnvStr(Me.TeacherId))
             sb.AppendLine(" AND ")
             sb.AppendLine("     MenuNo = " & ComShare.clsUtil.gfncNullCnvInt(Me.MenuNo.ToString))
+            sb.AppendLine(" AND ")
+            sb.AppendLine("     Nendo = " & ComShare.clsUtil.gfncNullCnvInt(G_Nendo.ToString))
             prmDB.Execute(sb.ToString, False)
 
         Catch ex As Exception
