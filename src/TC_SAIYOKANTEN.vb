@@ -230,8 +230,8 @@ Public Class TC_SAIYOKANTEN
             SQL.AppendLine("     ," & clsUtil.gfncNullCnvInt(KantenCd.ToString))
             SQL.AppendLine("     ," & clsUtil.gfncNullCnvInt(RitsuA.ToString))
             SQL.AppendLine("     ," & clsUtil.gfncNullCnvInt(RitsuB.ToString))
-            SQL.AppendLine("     ," & clsUtil.gfncNullCnvInt(TestOmomi.ToString))
-            SQL.AppendLine("     ," & clsUtil.gfncNullCnvInt(HojoOmomi.ToString))
+            SQL.AppendLine("     ," & TestOmomi.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            SQL.AppendLine("     ," & HojoOmomi.ToString(System.Globalization.CultureInfo.InvariantCulture))
             SQL.AppendLine(" ) ")
 
             prmDB.Execute(SQL.ToString, False)
@@ -256,8 +256,8 @@ Public Class TC_SAIYOKANTEN
             ' changing a key after saving points the update at a different row.
             SQL.AppendLine("      RitsuA = " & clsUtil.gfncNullCnvInt(RitsuA.ToString))
             SQL.AppendLine("     ,RitsuB = " & clsUtil.gfncNullCnvInt(RitsuB.ToString))
-            SQL.AppendLine("     ,TestOmomi = " & clsUtil.gfncNullCnvInt(TestOmomi.ToString))
-            SQL.AppendLine("     ,HojoOmomi = " & clsUtil.gfncNullCnvInt(HojoOmomi.ToString))
+            SQL.AppendLine("     ,TestOmomi = " & TestOmomi.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            SQL.AppendLine("     ,HojoOmomi = " & HojoOmomi.ToString(System.Globalization.CultureInfo.InvariantCulture))
 
             SQL.AppendLine(" WHERE ")
             ' 0 = 0 lets each key condition below begin with AND.
