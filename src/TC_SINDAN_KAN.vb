@@ -127,6 +127,8 @@ Public Class TC_SINDAN_KAN
             sql.AppendLine(" AND ")
             sql.AppendLine("     TestCd = " + ComShare.clsUtil.gfncNullCnvStr(Me.TestCd))
             sql.AppendLine(" AND ")
+            sql.AppendLine("     SubjectCd = " + ComShare.clsUtil.gfncNullCnvInt(Me.SubjectCd.ToString))
+            sql.AppendLine(" AND ")
             sql.AppendLine("     KantenCd = " + ComShare.clsUtil.gfncNullCnvInt(Me.KantenCd.ToString))
             sql.AppendLine(" AND ")
             sql.AppendLine("     Hyoka = " + ComShare.clsUtil.gfncNullCnvStr(Me.Hyoka))
