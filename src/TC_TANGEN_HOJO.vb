@@ -141,8 +141,11 @@ Public Class TC_TANGEN_HOJO
     ''' プロパティをコピーする
     ''' </summary>
     Public Sub CopyProperty(ByVal prmDAT As TC_TANGEN_HOJO)
-        ' The pair is copied directly, so a copy that differs only in PKantenCd or CKantenCd does
-        ' not set ModFlg. The setters below set it for each changed field.
+        ' The pair is copied directly, so ModFlg is set here when PKantenCd or CKantenCd differs.
+        ' The setters below set it for each changed field.
+        If Me.PKantenCd <> prmDAT.PKantenCd OrElse Me.CKantenCd <> prmDAT.CKantenCd Then
+            ModFlg = 1
+        End If
         Me.PKantenCd = prmDAT.PKantenCd
         Me.CKantenCd = prmDAT.CKantenCd
         Me.KantenNm = prmDAT.KantenNm
@@ -339,6 +342,7 @@ Public Class TC_TANGEN_HOJO
             strSQL.AppendLine(" UPDATE M_TANGEN_HOJO SET ")
             strSQL.AppendLine("      KantenCd = " & gfncNullCnvInt(Me.PKantenCd.ToString))
             strSQL.AppendLine("     ,RyoikiCd = " & gfncNullCnvInt(Me.CKantenCd.ToString))
+            strSQL.AppendLine("     ,KantenNm = " & gfncNullCnvStr(Me.KantenNm))
             strSQL.AppendLine("     ,Komoku = " & gfncNullCnvStr(Me.Komoku))
             strSQL.AppendLine("     ,Gengo = " & gfncNullCnvInt(Me.Gengo.ToString))
             strSQL.AppendLine("     ,Sort = " & gfncNullCnvInt(Me.Sort.ToString))
