@@ -793,9 +793,10 @@ Public Class LIST_TC_GAKUSYU_YOSU_SAVE
     Public Sub CopyPreviousGaki(prmNen As Integer, prmGaki As Integer)
         For Each Entity As TC_GAKUSYU_YOSU_SAVE In Me.FindListEx(prmNen, prmGaki)
             ' FindData never returns Nothing. For Gaki 1, which looks at term 0, or for any
-            ' entry with no previous-term match, the copied fields take the values of a new
-            ' TC_GAKUSYU_YOSU_SAVE.
+            ' entry with no previous-term match, it returns a new TC_GAKUSYU_YOSU_SAVE with
+            ' Nen -1, and the entry keeps its own values.
             Dim prevEntity As TC_GAKUSYU_YOSU_SAVE = Me.FindData(prmNen, prmGaki - 1, Entity.SubjectCd, Entity.KantenCd)
+            If prevEntity.Nen = -1 Then Continue For
 
             Entity.HyojiFlg = prevEntity.HyojiFlg
             Entity.KantenNm = prevEntity.KantenNm

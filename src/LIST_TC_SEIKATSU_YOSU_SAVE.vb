@@ -467,6 +467,9 @@ Public Class LIST_TC_SEIKATSU_YOSU_SAVE
     Public Sub CopyPreviousGaki(prmNen As Integer, prmGaki As Integer)
         For Each temp As TC_SEIKATSU_YOSU_SAVE In FindListEx(prmNen, prmGaki)
             Dim previous As TC_SEIKATSU_YOSU_SAVE = FindData(prmNen, prmGaki - 1, temp.RenNo)
+            ' With no previous-term item, FindData returns a new one with Nen -1; the item keeps
+            ' its own values.
+            If previous.Nen = -1 Then Continue For
 
             temp.HyojiFlg = previous.HyojiFlg
             temp.Komoku = previous.Komoku

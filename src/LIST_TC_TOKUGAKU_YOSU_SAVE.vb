@@ -636,9 +636,10 @@ Public Class LIST_TC_TOKUGAKU_YOSU_SAVE
 	''' <param name="prmGaki">対象学期</param>
 	Public Sub CopyPreviousGaki(prmNen As Integer, prmGaki As Integer)
 		For Each ItemList As TC_TOKUGAKU_YOSU_SAVE In FindListEx(prmNen, prmGaki)
-			' For term 1 this looks up term 0. When no row matches, the values come from a new
-			' object instead of a saved row.
+			' For term 1 this looks up term 0. When no row matches, FindDataEx returns a new
+			' object with Nen -1, and the item keeps its own values.
 			Dim ItemPreviousGaki As TC_TOKUGAKU_YOSU_SAVE = FindDataEx(prmNen, prmGaki - 1, ItemList.SubjectCd)
+			If ItemPreviousGaki.Nen = -1 Then Continue For
 			ItemList.HyojiFlg = ItemPreviousGaki.HyojiFlg
 			ItemList.Komoku = ItemPreviousGaki.Komoku
 			ItemList.KyokaSort = ItemPreviousGaki.KyokaSort
