@@ -142,11 +142,13 @@ Public Class LIST_TC_KYOKASHO_BUNRUI_KOMOKU
             .AppendLine("FROM")
             .AppendLine("    D_KYOKASHO_BUNRUI_KOMOKU")
             .AppendLine("WHERE")
-            ' Source rows are the shared master rows stored under teacher id "ZENKO". Only units
-            ' of the given grade and master subject with SakujoFlg not 1 are copied, and they are
-            ' re-keyed to this teacher, the current year, the grade, the class and the target
-            ' subject.
+            ' Source rows are the shared master rows stored under teacher id "ZENKO". Only rows of
+            ' the given grade and master subject whose unit, of the same year, has SakujoFlg not 1
+            ' are copied, and they are re-keyed to this teacher, the current year, the grade, the
+            ' class and the target subject.
             .AppendLine("    TeacherId = {0}", "ZENKO")
+            .AppendLine("AND Nen = {0}", prmNen)
+            .AppendLine("AND SubjectSeqNo = {0}", prmZenkoSubjectSeqNo)
             .AppendLine("AND KyoukashoTangenCd IN (")
             .AppendLine("        SELECT")
             .AppendLine("            KyoukashoTangenCd")
@@ -157,6 +159,7 @@ Public Class LIST_TC_KYOKASHO_BUNRUI_KOMOKU
             .AppendLine("        AND Nen = {0}", prmNen)
             .AppendLine("        AND SubjectSeqNo = {0}", prmZenkoSubjectSeqNo)
             .AppendLine("        AND SakujoFlg <> 1")
+            .AppendLine("        AND Nendo = D_KYOKASHO_BUNRUI_KOMOKU.Nendo")
             .AppendLine("    )")
         End With
 
