@@ -351,6 +351,7 @@ Public Class TC_TANGEN_SYO
     'プロパティコピー
     Public Sub CopyProperty(ByVal prmDAT As TC_TANGEN_SYO)
         Me.SubjectCd = prmDAT.SubjectCd
+        If Me.PKantenCd <> prmDAT.PKantenCd OrElse Me.CKantenCd <> prmDAT.CKantenCd Then Me.ModFlg = 1
         Me.PKantenCd = prmDAT.PKantenCd
         Me.CKantenCd = prmDAT.CKantenCd
         Me.Daisetsu = prmDAT.Daisetsu
