@@ -27,12 +27,13 @@ Public Class J17_24_AccountTests
         T.Exec("INSERT INTO M_TANGEN (TeacherId, Nendo, Nen, Gaki, SubjectCd, TangenCd, HoryuFlg) VALUES (@p0, 2024, 3, 3, 3, 'U3', 0)", id)
         Dim info As TC_INFO = New LIST_TC_INFO(T.Db, id).FindData(id)
         info.Gakisei = CInt(ComShare.CS.clsCst.学期制._2学期制)
+        info.LockFlg = 1
         info.UpdateData(T.Db)
 
         Assert.Equal(1L, CLng(T.Scalar("SELECT COUNT(*) FROM M_SAIYO WHERE TeacherId = @p0", id)))
         Assert.Equal(0L, CLng(T.Scalar("SELECT COUNT(*) FROM M_SAIYO WHERE Gaki = 3")))
         Assert.Equal("0,1", T.Scalar("SELECT Gaki || ',' || HoryuFlg FROM M_TANGEN WHERE TangenCd = 'U3'"))
-        Assert.Equal(1, CInt(T.Scalar("SELECT Gakisei FROM M_SENSEI WHERE TeacherId = @p0", id)))
+        Assert.Equal("1,1", T.Scalar("SELECT Gakisei || ',' || LockFlg FROM M_SENSEI WHERE TeacherId = @p0", id))
     End Sub
 
     ' J17 checks: blank find, the list's own switch (LIST_TC_INFO.updateM_SENSEI), SbnUpdate, delete.
@@ -45,8 +46,9 @@ Public Class J17_24_AccountTests
         Dim info As TC_INFO = lst.FindData("T1")
         info.ClassIdSbn = 9
         info.Gakisei = CInt(ComShare.CS.clsCst.学期制._2学期制_後期)
+        info.LockFlg = 1
         lst.updateM_SENSEI(info)
-        Assert.Equal(5, CInt(T.Scalar("SELECT ClassIdSbn FROM M_SENSEI")))
+        Assert.Equal("5,1", T.Scalar("SELECT ClassIdSbn || ',' || LockFlg FROM M_SENSEI"))
         Assert.Equal(0L, CLng(T.Scalar("SELECT COUNT(*) FROM M_SAIYO")))
         lst.updateM_SENSEI(info, True)
         Assert.Equal(9, CInt(T.Scalar("SELECT ClassIdSbn FROM M_SENSEI")))
@@ -64,6 +66,7 @@ Public Class J17_24_AccountTests
     <Fact>
     Public Sub J18_RadarChartAndMenuOption()
         T.Exec("INSERT INTO M_SENSEI_FNC (TeacherId, Nendo, Nen, RaderSort1, RaderDisp1) VALUES ('T1', 2024, 3, '3,1,2', '1,3')")
+        T.Exec("INSERT INTO M_MENUOPTION (TeacherId, Nendo, MenuNo, Menu1Flg) VALUES ('T1', 2023, 5, 1)")
         Dim fnc As TC_FNC = New LIST_TC_FNC(T.Db, "T1").FindData("T1", 3)
         Assert.Equal({3, 1}, fnc.GetRaderChartDisplay(1, True))
         Assert.Equal(2, fnc.GetDisplayKantemCount(1, True))
@@ -77,6 +80,9 @@ Public Class J17_24_AccountTests
         lst.SetData(opt)
         lst.updateM_MENUOPTION()
         Assert.Equal(1, CInt(T.Scalar("SELECT Menu1Flg FROM M_MENUOPTION WHERE TeacherId = 'T1' AND Nendo = 2024 AND MenuNo = 5")))
+        opt.Menu1Flg = 0
+        lst.updateM_MENUOPTION()
+        Assert.Equal("2023:1,2024:0", T.Scalar("SELECT group_concat(x) FROM (SELECT Nendo || ':' || Menu1Flg AS x FROM M_MENUOPTION ORDER BY Nendo)"))
     End Sub
 
     ' J18 checks: blank defaults on a miss, a gap in the stored list, text matching of codes,

@@ -159,6 +159,16 @@ Public Class J17_24_TangenTests
         Assert.Equal(90, tcn.L_TC_KANTEN.HaitenTotal(both))
     End Sub
 
+    ' J24 check: the unit summary sums U9's viewpoints on a copy, so a second call gives the same
+    ' total and the stored row keeps its own points.
+    <Fact>
+    Public Sub J24_UnitSummaryLeavesTheStoredRows()
+        Dim tcn As TCN = ScoredTcn(1, 0)
+        Assert.Equal(80, tcn.L_TC_KANTEN.PickupTangenSummary(tcn, 1, 3, -1).Single.Haiten)
+        Assert.Equal(80, tcn.L_TC_KANTEN.PickupTangenSummary(tcn, 1, 3, -1).Single.Haiten)
+        Assert.Equal(30, tcn.L_TC_KANTEN.FindData(1, 3, "U9", 11, 1).Haiten)
+    End Sub
+
     ' J24 check: a 国語 unit without language weighting whose only viewpoint is 知技漢字 gets the
     ' rates -1; LIST_TC_KANTEN_ONLY gives one row per viewpoint, held only if all units are.
     <Fact>

@@ -171,6 +171,10 @@ Public Class J25_33_GroupCommentTests
         Assert.Equal("T31:11:C:くり上がりに注意", T.Db.Fill("SELECT TestCd, KantenCd, Hyoka, Sindanbun FROM M_SINDAN_KAN WHERE Nendo = 2024").Rows.Cast(Of DataRow).
                      Select(Function(r) $"{r!TestCd}:{r!KantenCd}:{r!Hyoka}:{r!Sindanbun}").Single)
 
+        ' The same test, viewpoint and mark under another subject is a row of its own.
+        Call New TC_SINDAN_KAN With {.TeacherId = "T1", .Nen = 3, .SubjectCd = 4, .TestCd = "T31", .KantenCd = 11, .Hyoka = "C", .Sindanbun = "別"}.updateM_SINDAN_KAN(T.Db)
+        Assert.Equal(2L, T.Scalar("SELECT COUNT(*) FROM M_SINDAN_KAN WHERE TestCd = 'T31' AND KantenCd = 11"))
+
         tcn = NewTcn(clsCst.メニューNO.診断登録)
         ' GetSindan takes the packed viewpoint code and looks the note up by its parent part.
         Assert.Equal("くり上がりに注意", tcn.L_TC_SINDAN_KAN.GetSindan(tcn, 1, 3, ComShare.clsUtil.GetKanten(11, 1), "C").Sindanbun)

@@ -59,6 +59,20 @@ Public Class J25_33_HojoMiniTests
         Assert.Equal(2, reread.LIST.Count)
     End Sub
 
+    ' J25 check: the template's item 1 of a subject other than the current one is saved with its
+    ' text and test flag.
+    <Fact>
+    Public Sub J25_DefaultSetSavesTheTemplatesFirstItem()
+        SeedTangen(1, 14, "U9")
+        Dim fix As New ComLib.DB.clsDB
+        fix.Connect(ComShare.GL.Path.P_FixPass, False)
+        fix.Execute("INSERT INTO FX_KANTEN_HOJO VALUES (2024, 'U9', 1, 'テスト', 1, 11, 11), (2024, 'U9', 2, '発表', 0, 12, 12)", Array.Empty(Of Object))
+        Dim hojo As New ComTangen.LIST_FX_KANTEN_HOJO(fix)
+        fix.DisConnect(True)
+        NewTcn(clsCst.メニューNO.単元配置).L_TC_TANGEN_HOJO.DefaultSet(hojo, 14, "U9")
+        Assert.Equal("1:テスト:1,2:発表:0", T.Scalar("SELECT group_concat(x) FROM (SELECT RenNo || ':' || Komoku || ':' || UseTest AS x FROM M_TANGEN_HOJO ORDER BY RenNo)"))
+    End Sub
+
     <Fact>
     Public Sub J25_ItemsOfAUnitNotOfThisTeacherOrYearAreNotLoaded()
         SeedTangen(1, 14, "U9")

@@ -117,5 +117,11 @@ Public Class J34_41_SeikatsuTokugakuTests
         subj.FindData(3, 1, 11).SubjectNm = "学級の時間"
         subj.CopyPreviousGaki(3, 2)
         Assert.Equal("学級の時間", subj.FindData(3, 2, 11).SubjectNm)
+
+        ' Term 1 has no previous term, so it keeps its own values.
+        subj.CopyPreviousGaki(3, 1)
+        yosu.CopyPreviousGaki(3, 1)
+        Assert.Equal("学級の時間", subj.FindData(3, 1, 11).SubjectNm)
+        Assert.Equal("学級", yosu.FindDataEx(3, 1, 11).Komoku)
     End Sub
 End Class

@@ -48,6 +48,18 @@ Public Class J34_41_SidoCsvTests
         Assert.Equal(0L, T.Scalar("SELECT COUNT(*) FROM M_SIDO_CSV"))
     End Sub
 
+    ' J36 check: defaults go under the grade passed in, and neither they nor the clear touch the
+    ' teacher's rows of an earlier year.
+    <Fact>
+    Public Sub J36_DefaultsForAGradeAndTheClearKeepEarlierYears()
+        T.Exec("INSERT INTO M_SIDO_CSV (TeacherId, Nendo, Nen, CsvId, Retsu) VALUES ('T1', 2023, 3, 1, 1), ('T1', 2023, 4, 1, 1)")
+        Dim csv As New LIST_TC_SIDO_CSV(T.Db, "T1", 4)
+        csv.InsertDefaultData("T1", 4)
+        Assert.Equal(48, csv.LIST.Count)
+        csv.SidoCsvClear()
+        Assert.Equal(2L, T.Scalar("SELECT COUNT(*) FROM M_SIDO_CSV WHERE Nendo = 2023"))
+    End Sub
+
     <Fact>
     Public Sub J36_EditedColumnsAreSavedSortedAndResetToDefaultNames()
         Dim csv As New LIST_TC_SIDO_CSV(T.Db, "T1", 3)

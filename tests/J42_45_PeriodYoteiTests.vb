@@ -247,6 +247,7 @@ Public Class J42_45_PeriodYoteiTests
     Public Sub J45_MergeTheSchoolScheduleAndPublishIt()
         AddYotei("ZENKO", "20240510", 0, "避難訓練", 0)
         AddYotei("ZENKO", "20240510", 2, "遠足", 0)
+        AddYotei("ZENKO", "20240513", 0, "振替休日", 1)
         Dim y As New LIST_TC_YOTEI(T.Db, "ZENKO")
         Dim day As LIST_TC_ZENKO_YOTEI = y.FIndZenko(#5/10/2024#)
         Assert.Equal("避難訓練,[2年]遠足", day.連結().Yotei)
@@ -255,6 +256,7 @@ Public Class J42_45_PeriodYoteiTests
         Assert.Equal("[2年]遠足", day.連結(New List(Of Integer) From {2, 3}).Yotei)
         Assert.True(day.HaveYotei(3))
         Assert.False(day.IsHoliday(3))
+        Assert.True(y.FIndZenko(#5/13/2024#).IsHoliday(3))       ' the all-grades entry's holiday
 
         Assert.False(LIST_TC_YOTEI.GetZenkoOpenFlag(T.Db))
         y.SetZenkoOpenFlag(T.Db, True)                           ' no "00000000" row: nothing

@@ -59,6 +59,15 @@ Public Class J52_55_KyoukashoTangenTests
 
     ' ---- J52 ----------------------------------------------------------------------------
 
+    ' J52 check: loading every row merges memo rows per teacher, so two teachers with the same
+    ' unit and memo number give two items.
+    <Fact>
+    Public Sub J52_AllRowsLoadKeepsEachTeachersUnitApart()
+        Kyo("K1", 1, "A")
+        Kyo("K1", 1, "B", teacher:="T2")
+        Assert.Equal(2, New LIST_TC_KYOUKASHO_TANGEN(T.Db).Count)
+    End Sub
+
     <Fact>
     Public Sub J52_PlanLoadsOneItemPerUnitAndSavesItsMemoRows()
         Kyo("K1", 1, "A")

@@ -105,6 +105,17 @@ Public Class J56_57_CategoryTests
         Assert.Equal(2, Count("D_KYOKASHO_DOTOKU_NAIYO_KOMOKU"))
     End Sub
 
+    ' J57 check: saving the tags keeps the tag of an earlier year whose unit is still there.
+    <Fact>
+    Public Sub J57_SavingKeepsTheTagsOfEarlierYears()
+        T.Exec("INSERT INTO D_KYOUKASHO_TANGEN (TeacherId, Nendo, KyoukashoTangenCd, TangenNm, Nen, ClassId, SubjectSeqNo, SubjectCd, Gaki, Sort, Jisuu," &
+               " JisakuFlg, SakujoFlg, RenNo, BunkatuNo) VALUES ('T1', 2023, 'K0', 'x', 3, 'C1', 3, 3, 1, 1, 2, 0, 0, 0, 0)")
+        T.Exec("INSERT INTO D_KYOKASHO_BUNRUI_KOMOKU (TeacherId, Nendo, Nen, ClassId, SubjectSeqNo, KyoukashoTangenCd, BunkatuNo, BunruiId) VALUES ('T1', 2023, 3, 'C1', 3, 'K0', 0, 4)")
+        Dim cats As New LIST_TC_KYOKASHO_BUNRUI_KOMOKU(T.Db, "T1", "C1")
+        cats.UpdateEx(T.Db, "T1", 3, "C1")
+        Assert.Equal(1, Count("D_KYOKASHO_BUNRUI_KOMOKU"))
+    End Sub
+
     <Fact>
     Public Sub EmptyIdsRemoveEveryTag_AndTagsOfMissingUnitsAreNotSaved()
         Unit("K1")
