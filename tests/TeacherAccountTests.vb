@@ -1,7 +1,7 @@
 Imports ComTeacher
 Imports Xunit
 
-' J17: teacher accounts (M_SENSEI through TC_INFO and LIST_TC_INFO).
+' Teacher accounts (M_SENSEI through TC_INFO and LIST_TC_INFO).
 Public Class TeacherAccountTests
     Implements IDisposable
 

@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports ComShare.GL
 Imports Xunit
 
-' J52-J55: a teacher's textbook-unit plan (D_KYOUKASHO_TANGEN): load/save, seeding from the
+' A teacher's textbook-unit plan (D_KYOUKASHO_TANGEN): load/save, seeding from the
 ' catalogue / the school-wide copy / a regional edition, term spreading, moves and cleanup.
-Public Class J52_55_KyoukashoTangenTests
+Public Class KyoukashoTangenTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -57,19 +57,17 @@ Public Class J52_55_KyoukashoTangenTests
         fix.DisConnect(True)
     End Sub
 
-    ' ---- J52 ----------------------------------------------------------------------------
-
-    ' J52 check: loading every row merges memo rows per teacher, so two teachers with the same
+    ' Loading every row merges memo rows per teacher, so two teachers with the same
     ' unit and memo number give two items.
     <Fact>
-    Public Sub J52_AllRowsLoadKeepsEachTeachersUnitApart()
+    Public Sub AllRowsLoadKeepsEachTeachersUnitApart()
         Kyo("K1", 1, "A")
         Kyo("K1", 1, "B", teacher:="T2")
         Assert.Equal(2, New LIST_TC_KYOUKASHO_TANGEN(T.Db).Count)
     End Sub
 
     <Fact>
-    Public Sub J52_PlanLoadsOneItemPerUnitAndSavesItsMemoRows()
+    Public Sub PlanLoadsOneItemPerUnitAndSavesItsMemoRows()
         Kyo("K1", 1, "A")
         Kyo("K1", 2, "B")
         Dim list As New LIST_TC_KYOUKASHO_TANGEN(T.Db, "T1", "C1")
@@ -119,10 +117,8 @@ Public Class J52_55_KyoukashoTangenTests
         Assert.Equal(0, Count("D_KYOKASHO_DOTOKU_NAIYO_KOMOKU"))
     End Sub
 
-    ' ---- J53 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J53_CopyFromFixInsertsMemoRowsInFirstTermWithHoursAndDefaultMoralItems()
+    Public Sub CopyFromFixInsertsMemoRowsInFirstTermWithHoursAndDefaultMoralItems()
         Fix("INSERT INTO FX_KYOKASHO_TANGEN VALUES ('K1', 3, 3, 'J1', 'たし算', 4, 1)")
         Fix("INSERT INTO FX_KYOKASHO_TANGEN VALUES ('K9', 3, 3, 'J2', 'ひき算', 4, 2)")
         Fix("INSERT INTO FX_MEATE VALUES (2024, 'K1', 1, 'm1'), (2024, 'K1', 2, 'm2')")
@@ -140,14 +136,14 @@ Public Class J52_55_KyoukashoTangenTests
     End Sub
 
     <Fact>
-    Public Sub J53_TcnWithoutPeriodRowsThrows()
+    Public Sub TcnWithoutPeriodRowsThrows()
         Dim list As New LIST_TC_KYOUKASHO_TANGEN
         Dim tcn As TCN = NewTcn(False)
         Assert.Throws(Of ArgumentOutOfRangeException)(Sub() list.CopyFromFix(T.Db, NewFx(), tcn, NewCl(0, 10, 8), False, 3, "C1", 3, 3, "J1"))
     End Sub
 
     <Fact>
-    Public Sub J53_CopyFromZenkoSharesMemosOverSplitPiecesAndCopiesTags()
+    Public Sub CopyFromZenkoSharesMemosOverSplitPiecesAndCopiesTags()
         Kyo("K1", 0, "", teacher:="ZENKO", seq:=2, jisuu:=2)
         Kyo("K1", 0, "", teacher:="ZENKO", seq:=2, jisuu:=2, bunkatu:=1)
         Kyo("K2", 0, "", teacher:="ZENKO", seq:=2, sakujo:=1)
@@ -164,7 +160,7 @@ Public Class J52_55_KyoukashoTangenTests
     End Sub
 
     <Fact>
-    Public Sub J53_CopyDefaultToSenseiTakesHoursFromSystemMasterForNon学内()
+    Public Sub CopyDefaultToSenseiTakesHoursFromSystemMasterForNon学内()
         clsGlobal.G_TeacherKbn = 2  ' 専科
         Dim sy As New ComSys.SY
         sy.L_SY_JISUU.LIST.Add(New ComSys.SY_JISUU With {.Nen = 3, .Gakisei = 1, .SubjectCd = 3, .Default1 = 2, .Default2 = 0, .Default3 = 9})
@@ -179,7 +175,7 @@ Public Class J52_55_KyoukashoTangenTests
     End Sub
 
     <Fact>
-    Public Sub J53_地域版FillsMissingTermsFromTheFirstTestFound()
+    Public Sub 地域版FillsMissingTermsFromTheFirstTestFound()
         Fix("INSERT INTO FX_TEST VALUES (2024, 'AB1X0000001', 3, 1, 3, 'AB', 3, 'S1', 'J1')")
         Fix("INSERT INTO FX_PAGE VALUES (2024, 'AB1X0000001', 1, 'U1'), (2024, 'AB120000001', 1, 'U2')")
         Fix("INSERT INTO FX_TANGEN (Nendo, TangenCd, TangenNm, Jisuu) VALUES (2024, 'U1', 'あ', 3), (2024, 'U2', 'い', -1)")
@@ -195,10 +191,8 @@ Public Class J52_55_KyoukashoTangenTests
         Assert.Equal("J1", rows(0)("JunkyoCd"))
     End Sub
 
-    ' ---- J54 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J54_学期振り分け学担SpreadsUnitsByHoursAndSavesThem()
+    Public Sub 学期振り分け学担SpreadsUnitsByHoursAndSavesThem()
         Kyo("K1", 1, "A", jisuu:=12)
         Kyo("K2", 0, "", jisuu:=7)
         Kyo("K3", 0, "", jisuu:=1)
@@ -213,10 +207,8 @@ Public Class J52_55_KyoukashoTangenTests
         Assert.Equal(3, Count("D_KYOUKASHO_TANGEN"))
     End Sub
 
-    ' ---- J55 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J55_CleanupDeletesUnitsWithoutClassSubjectButKeepsDummySlots()
+    Public Sub CleanupDeletesUnitsWithoutClassSubjectButKeepsDummySlots()
         clsGlobal.G_TeacherKbn = 2  ' 専科: not 教師
         Kyo("K1", 1, "A", seq:=5)
         Kyo("K9", 0, "", seq:=905)
@@ -230,7 +222,7 @@ Public Class J52_55_KyoukashoTangenTests
     End Sub
 
     <Fact>
-    Public Sub J55_MovedUnitIsRecordedAndUndoRestoresItsSlot()
+    Public Sub MovedUnitIsRecordedAndUndoRestoresItsSlot()
         Kyo("K1", 0, "", seq:=3)
         Dim src As New LIST_TC_KYOUKASHO_TANGEN(T.Db, "T1", "C1")
         Dim unit As TC_KYOUKASHO_TANGEN = src(0)
@@ -261,7 +253,7 @@ Public Class J52_55_KyoukashoTangenTests
     End Sub
 
     <Fact>
-    Public Sub J55_CleanupFor教師UndoesAMovedUnitInsteadOfDeletingIt()
+    Public Sub CleanupFor教師UndoesAMovedUnitInsteadOfDeletingIt()
         Kyo("K1", 0, "", seq:=6)
         T.Exec("INSERT INTO D_KYOKASHO_MOVED VALUES ('T1', 2024, 'K1', 3, 'C1', 6, 3)")
         Dim subjects As New ComClass.LIST_JD_MSUBJECT

@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports ComShare.CS
 Imports Xunit
 
-' J11 unit and elective-class combo boxes, J12 unit checks before testing, J13 the viewpoint
+' Unit and elective-class combo boxes, unit checks before testing, the viewpoint
 ' columns to print (TCN).
-Public Class J10_16_UnitCheckTests
+Public Class UnitCheckTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -27,7 +27,7 @@ Public Class J10_16_UnitCheckTests
     End Sub
 
     Private Function Load(Optional menu As clsCst.メニューNO = clsCst.メニューNO.単元修正) As TCN
-        Dim tc As TC = J10_16_MenuListTests.MakeTc(T, 0, Sy)
+        Dim tc As TC = MenuListTests.MakeTc(T, 0, Sy)
         T.Exec("DELETE FROM M_SENSEI")
         Return New TCN(menu, T.Db, Sy, tc, "T1", 3, False, False)
     End Function

@@ -1,9 +1,9 @@
 Imports ComTeacher
 Imports Xunit
 
-' J23–J24: units, their viewpoints and sub-questions; scoring units and picking units and
+' Units, their viewpoints and sub-questions; scoring units and picking units and
 ' viewpoints for reports.
-Public Class J17_24_TangenTests
+Public Class TangenTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -20,10 +20,10 @@ Public Class J17_24_TangenTests
         T.Exec("INSERT INTO M_KANTEN (TeacherId, Nendo, TangenCd, Nyujun, KantenCd, RyoikiCd, Haiten, HyokaA, HyokaB) VALUES ('T1', 2024, @p0, @p1, @p2, @p3, @p4, @p5, @p6)", cd, nyujun, p, c, haiten, a, b)
     End Sub
 
-    ' J23: a unit and its viewpoint are saved through the lists; the viewpoint's parent and child
+    ' A unit and its viewpoint are saved through the lists; the viewpoint's parent and child
     ' codes go to KantenCd and RyoikiCd, and the loaded list finds it again.
     <Fact>
-    Public Sub J23_SaveUnitAndViewpoint()
+    Public Sub SaveUnitAndViewpoint()
         Dim tan As New LIST_TC_TANGEN(T.Db, "T1", 3)
         tan.SetData(New TC_TANGEN With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .TangenCd = "U9", .TangenNm = "たし算", .Sort = 1, .TangenKbn = 1, .HoryuFlg = 0})
         tan.updateM_TANGEN()
@@ -36,9 +36,9 @@ Public Class J17_24_TangenTests
         Assert.Equal(20, New LIST_TC_KANTEN(T.Db, "T1", 3).FindData(1, 3, "U9", 11, 1).Haiten)
     End Sub
 
-    ' J23 checks: misses, held and mini-test units hidden, the data-less constructor, the ★ mark.
+    ' Misses, held and mini-test units hidden, the data-less constructor, the ★ mark.
     <Fact>
-    Public Sub J23_HiddenUnitsAndMisses()
+    Public Sub HiddenUnitsAndMisses()
         SeedUnit("U1", 1, 1)
         SeedUnit("UH", 1, 1, horyu:=1)
         SeedUnit("UM", 1, CInt(ComShare.CS.clsCst.単元区分.ミニテスト))
@@ -56,10 +56,10 @@ Public Class J17_24_TangenTests
         Assert.Equal("★U1", u.ToString)
     End Sub
 
-    ' J23 checks: a loaded viewpoint set again through SetData is replaced (no second row, an
+    ' A loaded viewpoint set again through SetData is replaced (no second row, an
     ' UPDATE); deleting a viewpoint of a teacher sub-unit also drops its sub-questions and scores.
     <Fact>
-    Public Sub J23_ViewpointReplaceAndCascadeDelete()
+    Public Sub ViewpointReplaceAndCascadeDelete()
         SeedUnit("US", 1, CInt(ComShare.CS.clsCst.単元区分.ティーチャー小単元))
         SeedKanten("US", 1, 11, 1, 20, 16, 12)
         T.Exec("INSERT INTO M_TANGEN_SYO (TeacherId, Nendo, Nen, SubjectCd, TangenCd, RenNo, KantenCd, RyoikiCd, Haiten) VALUES ('T1', 2024, 3, 3, 'US', 1, 11, 1, 5), ('T1', 2024, 3, 3, 'US', 2, 12, 1, 5)")
@@ -83,9 +83,9 @@ Public Class J17_24_TangenTests
         Assert.Equal("T2-001", T.Scalar("SELECT group_concat(JidoId) FROM D_TOKUTEN_SYO"))
     End Sub
 
-    ' J23: sub-questions are saved, replaced by key, and dropped for the checked terms.
+    ' Sub-questions are saved, replaced by key, and dropped for the checked terms.
     <Fact>
-    Public Sub J23_SubQuestions()
+    Public Sub SubQuestions()
         SeedUnit("US", 1, CInt(ComShare.CS.clsCst.単元区分.ティーチャー小単元))
         Dim syo As New LIST_TC_TANGEN_SYO(T.Db, "T1", 3)
         syo.SetData(New TC_TANGEN_SYO With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .TangenCd = "US", .RenNo = 1, .PKantenCd = 11, .CKantenCd = 1, .Haiten = 5})
@@ -124,10 +124,10 @@ Public Class J17_24_TangenTests
         Return New TCN(ComShare.CS.clsCst.メニューNO.診断登録, T.Db, sy, tc, "T1", 3, False, False)
     End Function
 
-    ' J24: after loading, the unit carries its point total and A rate; with 通常 units adopted
+    ' After loading, the unit carries its point total and A rate; with 通常 units adopted
     ' the report picks U9 and its viewpoints, and the totals count them.
     <Fact>
-    Public Sub J24_ScoreAndPickForReports()
+    Public Sub ScoreAndPickForReports()
         Dim tcn As TCN = ScoredTcn(1, 0)
         Dim u9 As TC_TANGEN = tcn.L_TC_TANGEN.FindData(1, 3, "U9")
         Assert.Equal("80|80|60", u9.HaitenGoukei & "|" & u9.HyokaARitu & "|" & u9.HyokaBRitu)
@@ -142,10 +142,10 @@ Public Class J17_24_TangenTests
         Assert.Equal(30, tcn.L_TC_KANTEN.HaitenTotal(u9, 11001))
     End Sub
 
-    ' J24 checks: with only 選択 units adopted, U9 drops out and U8 stays (also as a chosen
+    ' With only 選択 units adopted, U9 drops out and U8 stays (also as a chosen
     ' elective); viewpoints merge across units and per parent code.
     <Fact>
-    Public Sub J24_AdoptionFlagsAndMerging()
+    Public Sub AdoptionFlagsAndMerging()
         Dim tcn As TCN = ScoredTcn(0, 1)
         Assert.Equal({"U8"}, tcn.L_TC_TANGEN.PickupTangen(tcn, 1, 3).Select(Function(x) x.TangenCd))
         Assert.Equal({"U8"}, tcn.L_TC_TANGEN.PickupTangen(tcn, 3).Select(Function(x) x.TangenCd))
@@ -159,20 +159,20 @@ Public Class J17_24_TangenTests
         Assert.Equal(90, tcn.L_TC_KANTEN.HaitenTotal(both))
     End Sub
 
-    ' J24 check: the unit summary sums U9's viewpoints on a copy, so a second call gives the same
+    ' The unit summary sums U9's viewpoints on a copy, so a second call gives the same
     ' total and the stored row keeps its own points.
     <Fact>
-    Public Sub J24_UnitSummaryLeavesTheStoredRows()
+    Public Sub UnitSummaryLeavesTheStoredRows()
         Dim tcn As TCN = ScoredTcn(1, 0)
         Assert.Equal(80, tcn.L_TC_KANTEN.PickupTangenSummary(tcn, 1, 3, -1).Single.Haiten)
         Assert.Equal(80, tcn.L_TC_KANTEN.PickupTangenSummary(tcn, 1, 3, -1).Single.Haiten)
         Assert.Equal(30, tcn.L_TC_KANTEN.FindData(1, 3, "U9", 11, 1).Haiten)
     End Sub
 
-    ' J24 check: a 国語 unit without language weighting whose only viewpoint is 知技漢字 gets the
+    ' A 国語 unit without language weighting whose only viewpoint is 知技漢字 gets the
     ' rates -1; LIST_TC_KANTEN_ONLY gives one row per viewpoint, held only if all units are.
     <Fact>
-    Public Sub J24_FilteredUnitAndViewpointOnlyList()
+    Public Sub FilteredUnitAndViewpointOnlyList()
         T.Exec("INSERT INTO M_SENSEI (TeacherId, TeacherNm, TeacherKbn, Gakisei) VALUES ('T1', '佐藤', 1, 0)")
         SeedUnit("K1", 1, 1, subj:=1)
         SeedKanten("K1", 1, 11, 12, 20, 16, 12)

@@ -1,8 +1,8 @@
 Imports ComTeacher
 Imports Xunit
 
-' J17–J20: teacher accounts, display preferences, special-activity items, publishing a class.
-Public Class J17_24_AccountTests
+' Teacher accounts, display preferences, special-activity items, publishing a class.
+Public Class AccountTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -11,10 +11,10 @@ Public Class J17_24_AccountTests
         T.Dispose()
     End Sub
 
-    ' J17: a new ID is made, the teacher is saved through the list, found by name, and switching
+    ' A new ID is made, the teacher is saved through the list, found by name, and switching
     ' the loaded 3-term teacher to 2 terms drops the term-3 adoptions and parks the term-3 units.
     <Fact>
-    Public Sub J17_NewTeacherAndThreeToTwoTermSwitch()
+    Public Sub NewTeacherAndThreeToTwoTermSwitch()
         Dim id As String = TC_INFO.SbnTeacherId()
         Assert.Matches("^T\d{12}[A-Z0-9]{3}$", id)
         Dim lst As New LIST_TC_INFO(T.Db)
@@ -36,9 +36,9 @@ Public Class J17_24_AccountTests
         Assert.Equal("1,1", T.Scalar("SELECT Gakisei || ',' || LockFlg FROM M_SENSEI WHERE TeacherId = @p0", id))
     End Sub
 
-    ' J17 checks: blank find, the list's own switch (LIST_TC_INFO.updateM_SENSEI), SbnUpdate, delete.
+    ' Blank find, the list's own switch (LIST_TC_INFO.updateM_SENSEI), SbnUpdate, delete.
     <Fact>
-    Public Sub J17_ListUpdateKeepsSbnUnlessAskedAndDeletes()
+    Public Sub ListUpdateKeepsSbnUnlessAskedAndDeletes()
         T.Exec("INSERT INTO M_SENSEI (TeacherId, TeacherNm, TeacherKbn, Gakisei, ClassIdSbn, JidoIdSbn) VALUES ('T1', '佐藤', 1, 0, 5, 6)")
         T.Exec("INSERT INTO M_SAIYO (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestCd) VALUES ('T1', 2024, 3, 3, 3, 'T33')")
         Dim lst As New LIST_TC_INFO(T.Db, "T1")
@@ -62,9 +62,9 @@ Public Class J17_24_AccountTests
         lst.updateM_SENSEI(info)
         Assert.Equal(0L, CLng(T.Scalar("SELECT COUNT(*) FROM M_SENSEI")))
     End Sub
-    ' J18: radar-chart settings read back per grade, and a menu option saved for the year.
+    ' Radar-chart settings read back per grade, and a menu option saved for the year.
     <Fact>
-    Public Sub J18_RadarChartAndMenuOption()
+    Public Sub RadarChartAndMenuOption()
         T.Exec("INSERT INTO M_SENSEI_FNC (TeacherId, Nendo, Nen, RaderSort1, RaderDisp1) VALUES ('T1', 2024, 3, '3,1,2', '1,3')")
         T.Exec("INSERT INTO M_MENUOPTION (TeacherId, Nendo, MenuNo, Menu1Flg) VALUES ('T1', 2023, 5, 1)")
         Dim fnc As TC_FNC = New LIST_TC_FNC(T.Db, "T1").FindData("T1", 3)
@@ -85,10 +85,10 @@ Public Class J17_24_AccountTests
         Assert.Equal("2023:1,2024:0", T.Scalar("SELECT group_concat(x) FROM (SELECT Nendo || ':' || Menu1Flg AS x FROM M_MENUOPTION ORDER BY Nendo)"))
     End Sub
 
-    ' J18 checks: blank defaults on a miss, a gap in the stored list, text matching of codes,
+    ' Blank defaults on a miss, a gap in the stored list, text matching of codes,
     ' and a second save of a loaded row through SetData becoming an UPDATE.
     <Fact>
-    Public Sub J18_RadarChartRules()
+    Public Sub RadarChartRules()
         Dim lst As New LIST_TC_FNC(T.Db, "T1")
         Dim blank As TC_FNC = lst.FindData("", 3)
         Assert.Equal("1,2,3,4", blank.RaderSort1)
@@ -104,9 +104,9 @@ Public Class J17_24_AccountTests
         Assert.Equal({1, 2}, New LIST_TC_FNC(T.Db, "T1").FindData("T1", 3).GetRaderChartSort(3, False))
     End Sub
 
-    ' J19: an item saved through the list shows in the teacher context's 係 choices (J05).
+    ' An item saved through the list shows in the teacher context's 係 choices.
     <Fact>
-    Public Sub J19_KomokuSavedAndOffered()
+    Public Sub KomokuSavedAndOffered()
         T.Exec("INSERT INTO M_SENSEI (TeacherId, TeacherNm, TeacherKbn, Gakisei) VALUES ('T1', '佐藤', 1, 0)")
         Dim lst As New LIST_TC_KOMOKU(T.Db, "T1")
         lst.SetData(New TC_KOMOKU With {.TeacherId = "T1", .RenNo = 4, .Gkatsu = "新聞係"})
@@ -121,9 +121,9 @@ Public Class J17_24_AccountTests
         Assert.Equal({"新聞係"}, items)
     End Sub
 
-    ' J20: publishing a loaded class writes OpenFlg; ToString with and without the teacher name.
+    ' Publishing a loaded class writes OpenFlg; ToString with and without the teacher name.
     <Fact>
-    Public Sub J20_PublishClass()
+    Public Sub PublishClass()
         T.Exec("INSERT INTO M_SENSEI (TeacherId, TeacherNm, TeacherKbn) VALUES ('T1', '佐藤', 1)")
         T.Exec("INSERT INTO M_CLASS (TeacherId, ClassId, Nendo, Nen, Kumi, ClassKbn, OpenFlg) VALUES ('T1', 'C1', 2024, 3, '1', 0, 0)")
         Dim cls As TC_CLASS = New LIST_TC_CLASS(T.Db, "T1").FindData("T1", "C1")

@@ -2,8 +2,8 @@ Imports ComTeacher
 Imports ComSys
 Imports Xunit
 
-' J36: guidance-record CSV columns (M_SIDO_CSV through LIST_TC_SIDO_CSV).
-Public Class J34_41_SidoCsvTests
+' Guidance-record CSV columns (M_SIDO_CSV through LIST_TC_SIDO_CSV).
+Public Class SidoCsvTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -24,7 +24,7 @@ Public Class J34_41_SidoCsvTests
     End Sub
 
     <Fact>
-    Public Sub J36_DefaultColumnsAreInsertedInCatalogueOrderAndCleared()
+    Public Sub DefaultColumnsAreInsertedInCatalogueOrderAndCleared()
         Dim csv As New LIST_TC_SIDO_CSV(T.Db, "T1", 3)
         Assert.Empty(csv.LIST)
         ' 5 fixed + 2 subjects x 2 viewpoints + 2 ratings + 3 + 4 + 10 + 4 + 2 + 2 foreign + moral 2 + 10 spare.
@@ -48,10 +48,10 @@ Public Class J34_41_SidoCsvTests
         Assert.Equal(0L, T.Scalar("SELECT COUNT(*) FROM M_SIDO_CSV"))
     End Sub
 
-    ' J36 check: defaults go under the grade passed in, and neither they nor the clear touch the
+    ' Defaults go under the grade passed in, and neither they nor the clear touch the
     ' teacher's rows of an earlier year.
     <Fact>
-    Public Sub J36_DefaultsForAGradeAndTheClearKeepEarlierYears()
+    Public Sub DefaultsForAGradeAndTheClearKeepEarlierYears()
         T.Exec("INSERT INTO M_SIDO_CSV (TeacherId, Nendo, Nen, CsvId, Retsu) VALUES ('T1', 2023, 3, 1, 1), ('T1', 2023, 4, 1, 1)")
         Dim csv As New LIST_TC_SIDO_CSV(T.Db, "T1", 4)
         csv.InsertDefaultData("T1", 4)
@@ -61,7 +61,7 @@ Public Class J34_41_SidoCsvTests
     End Sub
 
     <Fact>
-    Public Sub J36_EditedColumnsAreSavedSortedAndResetToDefaultNames()
+    Public Sub EditedColumnsAreSavedSortedAndResetToDefaultNames()
         Dim csv As New LIST_TC_SIDO_CSV(T.Db, "T1", 3)
         csv.InsertDefaultData("T1", 3)
 

@@ -4,9 +4,9 @@ Imports ComTeacher
 Imports ComShare.CS
 Imports Xunit
 
-' J14 the term and holiday status of a date, J15 terms and months, J16 carrying term and holiday
+' The term and holiday status of a date, terms and months, carrying term and holiday
 ' changes into the attendance book and the profile (TCN).
-Public Class J10_16_CalendarTests
+Public Class CalendarTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -23,14 +23,14 @@ Public Class J10_16_CalendarTests
         T.Dispose()
     End Sub
 
-    ''' <summary>J14 periods: three terms (M_PERIOD Gakisei 1), teacher on the three-term
+    ''' <summary>Periods: three terms (M_PERIOD Gakisei 1), teacher on the three-term
     ''' system; loads the menu that reads M_PERIOD and M_PERIOD_WEEK.</summary>
     Private Function Load(Optional seedPeriod As Boolean = True) As TCN
         If seedPeriod Then
             T.Exec("INSERT INTO M_PERIOD (TeacherId, Nendo, Gakisei, Period1F, Period1T, Period2F, Period2T, Period3F, Period3T) VALUES ('T1',2024,1,'20240401','20240719','20240826','20241227','20250107','20250325')")
         End If
         Dim sy As ComSys.SY = Nothing
-        Tc = J10_16_MenuListTests.MakeTc(T, 0, sy)
+        Tc = MenuListTests.MakeTc(T, 0, sy)
         T.Exec("DELETE FROM M_SENSEI")
         Return New TCN(clsCst.メニューNO.時間割, T.Db, sy, Tc, "T1", 3, False, False)
     End Function

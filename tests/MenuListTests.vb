@@ -2,8 +2,8 @@ Imports ComTeacher
 Imports ComShare.CS
 Imports Xunit
 
-' J10: the working lists each menu loads (TCN.ProcNew and the TCN constructors).
-Public Class J10_16_MenuListTests
+' The working lists each menu loads (TCN.ProcNew and the TCN constructors).
+Public Class MenuListTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -61,7 +61,7 @@ Public Class J10_16_MenuListTests
 
     <Fact>
     Public Sub UnitOfUnknownTermIsHeldInMemory()
-        ' J10 exercise: a two-term teacher with a unit of term 3.
+        ' A two-term teacher with a unit of term 3.
         Dim sy As ComSys.SY = Nothing
         Dim tc As TC = MakeTc(T, 1, sy)
         T.Exec("INSERT INTO M_TANGEN (TeacherId, Nendo, Nen, Gaki, SubjectCd, TangenCd, TangenNm, TangenKbn, HoryuFlg) VALUES ('T1',2024,3,3,3,'U1','たし算',1,0)")

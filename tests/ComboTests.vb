@@ -4,8 +4,8 @@ Imports ComControl
 Imports clsGlobal = ComShare.GL.clsGlobal
 Imports Xunit
 
-' J03 grade/class/subject combos, J04 term/month/day combos, J05 special-activity choices.
-Public Class J01_09_ComboTests
+' Grade/class/subject combos, term/month/day combos, special-activity choices.
+Public Class ComboTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -21,15 +21,15 @@ Public Class J01_09_ComboTests
     End Function
 
     Private Function Login(Optional kbn As Integer = 1, Optional gakisei As Integer = 0) As TC
-        J01Seed.Teacher(T, "T1", "山田", kbn, gakisei)
-        J01Seed.Class(T, "T1", "C1", 3, "1", 0, 3)
-        J01Seed.Class(T, "T1", "C2", 5, "2", 0, 1)
-        J01Seed.Class(T, "T1", "C3", 3, "2", 1, 1)
-        Return New TC(T.Db, J01Seed.Sy(), "T1")
+        Seed.Teacher(T, "T1", "山田", kbn, gakisei)
+        Seed.Class(T, "T1", "C1", 3, "1", 0, 3)
+        Seed.Class(T, "T1", "C2", 5, "2", 0, 1)
+        Seed.Class(T, "T1", "C3", 3, "2", 1, 1)
+        Return New TC(T.Db, Seed.Sy(), "T1")
     End Function
 
     <Fact>
-    Public Sub J03_GradeAndClassCombos()
+    Public Sub GradeAndClassCombos()
         Dim tc As TC = Login()
         Dim cmb As New ComClassicComboBox
         tc.SetNenCombo(cmb)
@@ -54,7 +54,7 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J03_SubjectCombosFollowGradeAndSpecialistAssignments()
+    Public Sub SubjectCombosFollowGradeAndSpecialistAssignments()
         Dim tc As TC = Login()
         Dim cmb As New ComClassicComboBox
         tc.SetSubjectCombo(cmb)
@@ -69,9 +69,9 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J03_SpecialistSeesOnlyAssignedSubjects()
-        J01Seed.Senka(T, "T1", 3, 3)
-        J01Seed.Senka(T, "T1", 5, 1)
+    Public Sub SpecialistSeesOnlyAssignedSubjects()
+        Seed.Senka(T, "T1", 3, 3)
+        Seed.Senka(T, "T1", 5, 1)
         Dim tc As TC = Login(kbn:=2)
         Dim cmb As New ComClassicComboBox
         tc.SetSubjectCombo(cmb)
@@ -83,7 +83,7 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J04_TermCombos()
+    Public Sub TermCombos()
         Dim tc As TC = Login()
         Dim cmb As New ComClassicComboBox
         tc.SetGakiCombo(cmb)
@@ -99,7 +99,7 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J04_MonthAndDayCombos()
+    Public Sub MonthAndDayCombos()
         Dim tc As TC = Login()
         Dim cmb As New ComClassicComboBox
         tc.SetMonthCombo(cmb, "1")
@@ -114,7 +114,7 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J04_EmptyUnknownOrReversedRangesGiveNoRows()
+    Public Sub EmptyUnknownOrReversedRangesGiveNoRows()
         Dim tc As TC = Login()
         Dim cmb As New ComClassicComboBox
         For Each g In {"", "4"}
@@ -133,7 +133,7 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J04_TwoTermTeacherTakesTwoTermDefaultsAndOwnBounds()
+    Public Sub TwoTermTeacherTakesTwoTermDefaultsAndOwnBounds()
         Dim tc As TC = Login(gakisei:=1)
         Dim cmb As New ComClassicComboBox
         tc.SetGakiCombo(cmb)
@@ -148,12 +148,12 @@ Public Class J01_09_ComboTests
     End Sub
 
     <Fact>
-    Public Sub J05_ItemChoicesKeepNonEmptyValuesAndAddTheCurrentOne()
-        J01Seed.Teacher(T, "T1", "山田", 1)
+    Public Sub ItemChoicesKeepNonEmptyValuesAndAddTheCurrentOne()
+        Seed.Teacher(T, "T1", "山田", 1)
         T.Exec("INSERT INTO M_KOMOKU VALUES ('T1', 1, '係', 'J係', 'C係', '遠足')")
         T.Exec("INSERT INTO M_KOMOKU VALUES ('T1', 2, '', '', '', '')")
         T.Exec("INSERT INTO M_KOMOKU VALUES ('T1', 3, '委員会', 'J委員会', 'C委員会', '運動会')")
-        Dim tc As New TC(T.Db, J01Seed.Sy(), "T1")
+        Dim tc As New TC(T.Db, Seed.Sy(), "T1")
         Dim arrays As ArrayForm() = {AddressOf tc.SetGkatsuCombo, AddressOf tc.SetJkatsuCombo, AddressOf tc.SetCkatsuCombo, AddressOf tc.SetGyojiCombo}
         Dim combos As ComboForm() = {AddressOf tc.SetGkatsuCombo, AddressOf tc.SetJkatsuCombo, AddressOf tc.SetCkatsuCombo, AddressOf tc.SetGyojiCombo}
         Dim expect = {({"係", "委員会"}), ({"J係", "J委員会"}), ({"C係", "C委員会"}), ({"遠足", "運動会"})}

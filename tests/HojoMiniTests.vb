@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports ComShare.CS
 Imports Xunit
 
-' J25 supplementary-record items per unit (M_TANGEN_HOJO) and J26 mini tests
+' Supplementary-record items per unit (M_TANGEN_HOJO) and mini tests
 ' (M_TANGEN_MINI, M_KANTEN_MINI, M_SAIYO_MINI).
-Public Class J25_33_HojoMiniTests
+Public Class HojoMiniTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -30,10 +30,8 @@ Public Class J25_33_HojoMiniTests
                "VALUES ('T1', 2024, 3, @p0, @p1, @p2, 'たし算', 1, 1, 0, 1)", gaki, subj, cd)
     End Sub
 
-    ' ---------- J25 ----------
-
     <Fact>
-    Public Sub J25_ForeignLanguageDefaultsAreSavedAndDeletedByViewpoint()
+    Public Sub ForeignLanguageDefaultsAreSavedAndDeletedByViewpoint()
         SeedTangen(1, 14, "U9")
         Sy.L_SY_KANTEN.LIST.Add(New ComSys.SY_KANTEN With {.SubjectCd = 14, .KantenCd = 11011, .KantenNm = "聞くこと"})
         Dim tcn As TCN = NewTcn(clsCst.メニューNO.単元配置)
@@ -59,10 +57,10 @@ Public Class J25_33_HojoMiniTests
         Assert.Equal(2, reread.LIST.Count)
     End Sub
 
-    ' J25 check: the template's item 1 of a subject other than the current one is saved with its
+    ' The template's item 1 of a subject other than the current one is saved with its
     ' text and test flag.
     <Fact>
-    Public Sub J25_DefaultSetSavesTheTemplatesFirstItem()
+    Public Sub DefaultSetSavesTheTemplatesFirstItem()
         SeedTangen(1, 14, "U9")
         Dim fix As New ComLib.DB.clsDB
         fix.Connect(ComShare.GL.Path.P_FixPass, False)
@@ -74,7 +72,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J25_ItemsOfAUnitNotOfThisTeacherOrYearAreNotLoaded()
+    Public Sub ItemsOfAUnitNotOfThisTeacherOrYearAreNotLoaded()
         SeedTangen(1, 14, "U9")
         T.Exec("INSERT INTO M_TANGEN_HOJO (TeacherId, Nendo, Nen, SubjectCd, TangenCd, KantenCd, RyoikiCd, RenNo, Komoku, Sort, UseTest) VALUES ('T1', 2024, 3, 14, 'U9', 11, 11, 1, 'a', 1, 1)")
         T.Exec("INSERT INTO M_TANGEN_HOJO (TeacherId, Nendo, Nen, SubjectCd, TangenCd, KantenCd, RyoikiCd, RenNo, Komoku, Sort, UseTest) VALUES ('T1', 2024, 3, 14, 'U8', 11, 11, 1, 'b', 1, 1)")
@@ -88,7 +86,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J25_PickupKantenSkipsUnusedTestItemDeletedAndClearedItems()
+    Public Sub PickupKantenSkipsUnusedTestItemDeletedAndClearedItems()
         Dim L As New LIST_TC_TANGEN_HOJO(T.Db, Nothing, "T1", 3)
         L.外国語補助簿デフォルト設定(Sy, "U9")
         Assert.Equal({11011, 12012, 13013}, L.PickupKanten(14, "U9").ToArray)
@@ -102,8 +100,6 @@ Public Class J25_33_HojoMiniTests
         Assert.Equal(2, L.FindList(14, "", ComShare.clsUtil.GetKanten(0, 12))(0).RenNo)
     End Sub
 
-    ' ---------- J26 ----------
-
     Private Sub SeedMini(subj As Integer, haiten As Integer(), kanten As Integer())
         Dim tm As New TC_TANGEN_MINI With {.TeacherId = "T1", .Nen = 3, .MiniKbn = 1, .SubjectCd = subj, .TangenCd = "M1", .Gaki = 1, .TangenNm = "小テスト", .Sort = 1, .Gengo = 0}
         tm.updateM_TANGEN_MINI(T.Db)
@@ -116,7 +112,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J26_MiniTestUnitIsInsertedOnceAndPickedUp()
+    Public Sub MiniTestUnitIsInsertedOnceAndPickedUp()
         ComShare.GL.clsGlobal.G_Nen = 2
         Dim tcn As TCN = NewTcn(clsCst.メニューNO.ミニテスト学期区分, 2)
         Dim L As LIST_TC_TANGEN = tcn.L_TC_TANGEN
@@ -132,7 +128,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J26_WeightRateIsSpreadOverTheMiniViewpoints()
+    Public Sub WeightRateIsSpreadOverTheMiniViewpoints()
         SeedMini(3, {10, 10, 5, 5}, {11011, 11012, 12001, 12002})
         Dim tcn As TCN = NewTcn(clsCst.メニューNO.ミニテスト学期区分)
         tcn.L_TC_SAIYO_MINI.SetOmomiRitu()
@@ -148,7 +144,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J26_AllKantenGroupsByParentChildOrFullCode()
+    Public Sub AllKantenGroupsByParentChildOrFullCode()
         SeedMini(3, {10, 10, 5}, {11011, 11012, 12001})
         Dim tc As TC = NewTcn(clsCst.メニューNO.ミニテスト学期区分).TC
         Assert.Equal({11000, 12000}, tc.L_TC_TANGEN_MINI.GetAllKanten(1, 1, 3, clsCst.Enum集計単位.Pkanten).ToArray)
@@ -161,7 +157,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J26_SetDataMatchesTheRowsMiniKind()
+    Public Sub SetDataMatchesTheRowsMiniKind()
         SeedMini(3, {10}, {11011})
         Dim L As LIST_TC_SAIYO_MINI = NewTcn(clsCst.メニューNO.単元修正).L_TC_SAIYO_MINI
         L.SetData(New TC_SAIYO_MINI With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .MiniKbn = 1, .SubjectCd = 3, .HaneiRitsu = 30})
@@ -172,7 +168,7 @@ Public Class J25_33_HojoMiniTests
     End Sub
 
     <Fact>
-    Public Sub J26_SetOmomiRituOnATcnWithoutTcThrows()
+    Public Sub SetOmomiRituOnATcnWithoutTcThrows()
         SeedMini(3, {10}, {11011})
         ComDB.DBGlobal.G_SY = Sy
         Dim tcn As New TCN(T.Db, Sy, Nothing, "T1", 3)

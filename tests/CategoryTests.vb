@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports ComShare.GL
 Imports Xunit
 
-' J56-J57: category items per grade (M_BUNRUI_KOMOKU) and the tags of textbook units
+' Category items per grade (M_BUNRUI_KOMOKU) and the tags of textbook units
 ' (D_KYOKASHO_BUNRUI_KOMOKU, D_KYOKASHO_DOTOKU_NAIYO_KOMOKU).
-Public Class J56_57_CategoryTests
+Public Class CategoryTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -31,10 +31,8 @@ Public Class J56_57_CategoryTests
         Return CInt(T.Scalar("SELECT COUNT(*) FROM " & table))
     End Function
 
-    ' ---- J56 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J56_DefaultsAreStoredAndRenamingATaggedIdIsRefused()
+    Public Sub DefaultsAreStoredAndRenamingATaggedIdIsRefused()
         Dim list As New LIST_TC_BUNRUI_KOMOKU(T.Db, "T1")
         list.DefaultSetting(T.Db, NewSy(), "T1", 3)
         Assert.Equal(10, Count("M_BUNRUI_KOMOKU"))
@@ -75,10 +73,8 @@ Public Class J56_57_CategoryTests
         Assert.Equal("A", New LIST_TC_BUNRUI_KOMOKU(T.Db, "T1").Pickup(3, 2).NAME)
     End Sub
 
-    ' ---- J57 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J57_CategoryAndMoralTagsAreSetAndSaved()
+    Public Sub CategoryAndMoralTagsAreSetAndSaved()
         Unit("K1")
         Dim kyo As TC_KYOUKASHO_TANGEN = New LIST_TC_KYOUKASHO_TANGEN(T.Db, "T1", "C1").Item(0)
         Dim cats As New LIST_TC_KYOKASHO_BUNRUI_KOMOKU(T.Db, "T1", "C1")
@@ -105,9 +101,9 @@ Public Class J56_57_CategoryTests
         Assert.Equal(2, Count("D_KYOKASHO_DOTOKU_NAIYO_KOMOKU"))
     End Sub
 
-    ' J57 check: saving the tags keeps the tag of an earlier year whose unit is still there.
+    ' Saving the tags keeps the tag of an earlier year whose unit is still there.
     <Fact>
-    Public Sub J57_SavingKeepsTheTagsOfEarlierYears()
+    Public Sub SavingKeepsTheTagsOfEarlierYears()
         T.Exec("INSERT INTO D_KYOUKASHO_TANGEN (TeacherId, Nendo, KyoukashoTangenCd, TangenNm, Nen, ClassId, SubjectSeqNo, SubjectCd, Gaki, Sort, Jisuu," &
                " JisakuFlg, SakujoFlg, RenNo, BunkatuNo) VALUES ('T1', 2023, 'K0', 'x', 3, 'C1', 3, 3, 1, 1, 2, 0, 0, 0, 0)")
         T.Exec("INSERT INTO D_KYOKASHO_BUNRUI_KOMOKU (TeacherId, Nendo, Nen, ClassId, SubjectSeqNo, KyoukashoTangenCd, BunkatuNo, BunruiId) VALUES ('T1', 2023, 3, 'C1', 3, 'K0', 0, 4)")

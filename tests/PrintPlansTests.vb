@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports Xunit
 Imports G = ComShare.GL.clsGlobal
 
-' J46–J51: print-settings rows by title (M_PRINT_DEFAULT), feature switches, school-affairs
+' Print-settings rows by title (M_PRINT_DEFAULT), feature switches, school-affairs
 ' options, the weekly-plan and annual-plan print settings, and the annual-plan header (M_PLANS).
-Public Class J46_51_PrintPlansTests
+Public Class PrintPlansTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -31,7 +31,7 @@ Public Class J46_51_PrintPlansTests
     End Function
 
     <Fact>
-    Public Sub J46_StoreAndLoadARowByTitle()
+    Public Sub StoreAndLoadARowByTitle()
         Dim pd As New LIST_TC_PRINT_DEFAULT(T.Db, "T1")
         pd.SetData(New TC_PRINT_DEFAULT With {.TeacherId = "T1", .Title = "X", .S01 = "7"})
         pd.updateM_PRINT_DEFAULT()
@@ -46,7 +46,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J46_SetDataOverwritesTheLoadedRowAndSavesOnlyChanges()
+    Public Sub SetDataOverwritesTheLoadedRowAndSavesOnlyChanges()
         Row("T1", 2024, "X", "1", "2")
         Row("0000000000", 2024, "Shared", "9")
         Row("0000000000", 2023, "Old", "9")
@@ -70,7 +70,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J46_TitleWildcardAndIntSlots()
+    Public Sub TitleWildcardAndIntSlots()
         Row("T1", 2024, "B", "x")
         Row("T1", 2024, "A", "")
         Dim pd As New LIST_TC_PRINT_DEFAULT(T.Db, "T1")
@@ -86,7 +86,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J47_SwitchesAreCreatedOnFirstUse()
+    Public Sub SwitchesAreCreatedOnFirstUse()
         Dim pd As New LIST_TC_PRINT_DEFAULT(T.Db, "T1")
         Dim jisuu As TC_PRINT_DEFAULT = pd.週案時数表()
         Assert.Equal("45", jisuu.S05)
@@ -106,7 +106,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J47_DefaultsSavedOnlyWhenPassedToSetDataAndStoredValuesWin()
+    Public Sub DefaultsSavedOnlyWhenPassedToSetDataAndStoredValuesWin()
         Row("T1", 2024, "G_AnnounceTangen", "2")
         Row("0000000000", 2024, "NenkanSido", "8")
         Row("T1", 2024, "NenkanSido", "1")
@@ -129,7 +129,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J47_SubjectFlagForTheIdClassesOfAGrade()
+    Public Sub SubjectFlagForTheIdClassesOfAGrade()
         Dim tc As TC = NewTc(1)
         tc.L_TC_PRINT_DEFAULT.科目設定済フラグ(T.Db, tc, 3, 1)
         Assert.Equal("KamokuLoadFlag_C7", T.Scalar("SELECT group_concat(Title) FROM M_PRINT_DEFAULT"))
@@ -138,7 +138,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J48_SchoolAffairsOptions()
+    Public Sub SchoolAffairsOptions()
         Dim pd As New LIST_TC_PRINT_DEFAULT(T.Db, "T1")
         Assert.Equal(3, pd.校務支援通知表評価段階(1))
         Assert.True(pd.校務支援通知表Is観点名(1))
@@ -166,7 +166,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J48_GradeSymbolsCopyTheBaseRow()
+    Public Sub GradeSymbolsCopyTheBaseRow()
         Row("T1", 2024, "KoumuSeikatuYosuKigo", "A", "B", "C", "1", "0", "0")
         Dim pd As New LIST_TC_PRINT_DEFAULT(T.Db, "T1")
         Assert.Equal("A", pd.校務支援生活のようす評価記号().校務支援生活_記号変換("A"))
@@ -174,7 +174,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J48_RecordColumnNamesFromTheSavedRows()
+    Public Sub RecordColumnNamesFromTheSavedRows()
         Dim sy As New ComSys.SY
         sy.L_SY_SUBJECT.LIST.Add(New ComSys.SY_SUBJECT With {.SubjectCd = 1, .SubjectNm = "国語", .TestFlg = True})
         sy.L_SY_KANTEN.LIST.Add(New ComSys.SY_KANTEN With {.SubjectCd = 1, .KantenCd = 11000, .PKantenCd = 11, .KantenSeiNmKoumu = "関心"})
@@ -191,7 +191,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J49_WeeklyPlanPrintSettings()
+    Public Sub WeeklyPlanPrintSettings()
         Dim tc As TC = NewTc(1)
         Dim pd As LIST_TC_PRINT_DEFAULT = tc.L_TC_PRINT_DEFAULT
         Dim info As TC_週案印刷情報 = pd.週案印刷情報(tc)
@@ -215,7 +215,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J49_FontSizeZeroResetsEveryRow()
+    Public Sub FontSizeZeroResetsEveryRow()
         Row("T1", 2024, "F_SyuuanPrint", "1", "0", "10", "0", "佐藤")
         Dim tc As TC = NewTc(1)
         Dim pd As LIST_TC_PRINT_DEFAULT = tc.L_TC_PRINT_DEFAULT
@@ -229,7 +229,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J50_AnnualPlanPrintSettings()
+    Public Sub AnnualPlanPrintSettings()
         Dim tc As TC = NewTc(1)
         Dim info As TC_年間指導計画印刷情報 = tc.L_TC_PRINT_DEFAULT.年間指導計画印刷情報(tc, 3)
         Assert.True(info.印刷日)
@@ -253,7 +253,7 @@ Public Class J46_51_PrintPlansTests
     End Sub
 
     <Fact>
-    Public Sub J51_AnnualPlanHeader()
+    Public Sub AnnualPlanHeader()
         Dim plans As New LIST_TC_PLANS(T.Db, "T1")
         Assert.Equal("", plans.FindData().TeacherId)
         plans.SetDefault("T1", "山田")

@@ -2,8 +2,8 @@ Imports ComTeacher
 Imports ComLib.DB
 Imports Xunit
 
-' J34 comment sentence examples (M_BUNREI + fixdb.S_DBUNREI); J35 rating thresholds and auto-rating.
-Public Class J34_41_BunreiHyoteiTests
+' Comment sentence examples (M_BUNREI + fixdb.S_DBUNREI); rating thresholds and auto-rating.
+Public Class BunreiHyoteiTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -20,7 +20,7 @@ Public Class J34_41_BunreiHyoteiTests
     End Sub
 
     <Fact>
-    Public Sub J34_PhraseIsSavedNumberedAndFoundAsDuplicate()
+    Public Sub PhraseIsSavedNumberedAndFoundAsDuplicate()
         Dim list As New LIST_TC_BUNREI(T.Db)
         list.LIST.Add(New TC_BUNREI With {.TeacherId = "T1", .KomokuId = 5, .NEN = 3, .Point = 2, .Id = 0, .Bunrei = "よく頑張りました"})
         list.updateM_BUNREI()
@@ -32,7 +32,7 @@ Public Class J34_41_BunreiHyoteiTests
     End Sub
 
     <Fact>
-    Public Sub J34_FixedPhrasesJoinTheListButAreNeverWritten()
+    Public Sub FixedPhrasesJoinTheListButAreNeverWritten()
         SeedFix("INSERT INTO S_DBUNREI (KomokuId, NEN, Point, Bunrei, Id) VALUES (5, 3, 2, '進んで発表しました', 7)")
         T.Exec("INSERT INTO M_BUNREI (TeacherId, KomokuId, NEN, Point, Bunrei, Id) VALUES ('T1', 5, 3, 2, '自作の文', 4)")
 
@@ -50,7 +50,7 @@ Public Class J34_41_BunreiHyoteiTests
     End Sub
 
     <Fact>
-    Public Sub J34_SaveRules_EmptyTextDeletes_IdMinusOneUpdatesNothing_EmptyTextIsNoDuplicate()
+    Public Sub SaveRules_EmptyTextDeletes_IdMinusOneUpdatesNothing_EmptyTextIsNoDuplicate()
         T.Exec("INSERT INTO M_BUNREI (TeacherId, KomokuId, NEN, Point, Bunrei, Id) VALUES ('T1', 5, 3, 2, 'A', 41)")
         T.Exec("INSERT INTO M_BUNREI (TeacherId, KomokuId, NEN, Point, Bunrei, Id) VALUES ('T1', 5, 3, 2, 'B', 3)")
         T.Exec("INSERT INTO M_BUNREI (TeacherId, KomokuId, NEN, Point, Bunrei, Id) VALUES ('T2', 5, 3, 2, 'C', 90)")
@@ -78,7 +78,7 @@ Public Class J34_41_BunreiHyoteiTests
     End Function
 
     <Fact>
-    Public Sub J35_AutoRatingFlagsFollowSavedRowsAndStageCounts()
+    Public Sub AutoRatingFlagsFollowSavedRowsAndStageCounts()
         Dim ayumi As New TC_AYUMI_HYOTEI With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .AutoFlg = 1, .HyoteiA = 80, .HyoteiB = 50}
         ayumi.updateM_AYUMI_HYOTEI(T.Db)
         Dim sido As New LIST_TC_SIDO_HYOTEI(T.Db, "T1", 3)
@@ -109,7 +109,7 @@ Public Class J34_41_BunreiHyoteiTests
     End Sub
 
     <Fact>
-    Public Sub J35_SidoHyoteiSetDataUpdatesOrDeletesTheMatchingRow_MissIsBlank()
+    Public Sub SidoHyoteiSetDataUpdatesOrDeletesTheMatchingRow_MissIsBlank()
         Dim seed As New LIST_TC_SIDO_HYOTEI(T.Db, "T1", 3)
         seed.SetData(New TC_SIDO_HYOTEI With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .AutoFlg = 0, .HyoteiA = 2})
         seed.SetData(New TC_SIDO_HYOTEI With {.TeacherId = "T1", .Nen = 3, .Gaki = 2, .SubjectCd = 3, .AutoFlg = 0, .HyoteiA = 2})

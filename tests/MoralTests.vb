@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports ComShare.GL
 Imports Xunit
 
-' J58-J60: the moral-education (道徳) annual plan: adoption, lessons, viewpoints, aims,
+' The moral-education (道徳) annual plan: adoption, lessons, viewpoints, aims,
 ' evaluation items, support entries and checkpoints.
-Public Class J58_60_MoralTests
+Public Class MoralTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -24,10 +24,8 @@ Public Class J58_60_MoralTests
         T.Exec("INSERT INTO D_JIDO_CLASS VALUES ('P1', 'C1', 'C1')")
     End Sub
 
-    ' ---- J58 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J58_StandardLessonsReplaceTheTermsAndSortNoRestartsPerTerm()
+    Public Sub StandardLessonsReplaceTheTermsAndSortNoRestartsPerTerm()
         For Each r In {New Object() {1, 1, "K1", 1, 1}, New Object() {1, 2, "K2", 1, 2}, New Object() {2, 1, "K3", 2, 1}}
             T.Exec("INSERT INTO S_DOTOKU_KOUSEI VALUES (2024, 'D1', 1, @p0, @p1, @p2)", r(0), r(1), r(2))
             T.Exec("INSERT INTO S_DOTOKU_TANGEN VALUES (2024, 'D1', @p0, @p1, @p2, @p3, 'ねらい', 0)", r(2), "教材" & r(2).ToString, r(3), r(4))
@@ -73,7 +71,7 @@ Public Class J58_60_MoralTests
     End Sub
 
     <Fact>
-    Public Sub J58_AdoptionIsSavedOncePerGradeAndUpdatedInPlace()
+    Public Sub AdoptionIsSavedOncePerGradeAndUpdatedInPlace()
         Dim saiyo As New LIST_TC_DOTOKU_SAIYO(T.Db, "T1", 3)
         Assert.Equal(-1, saiyo.FindData().Nen)
         saiyo.SetData(New TC_DOTOKU_SAIYO With {.TeacherId = "T1", .Nen = 3, .DotokuCd = "D1", .MakerCd = "M1", .GakiSei = 1})
@@ -87,10 +85,8 @@ Public Class J58_60_MoralTests
         Assert.True(again.SameAllGaki())
     End Sub
 
-    ' ---- J59 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J59_DefaultViewpointsKeepTheFirstThree_AndAimsArePickedUp()
+    Public Sub DefaultViewpointsKeepTheFirstThree_AndAimsArePickedUp()
         Dim fix As New ComLib.DB.clsDB
         fix.Connect(Path.P_FixPass, False)
         fix.Execute("INSERT INTO FX_DOTOKU_KANTEN VALUES (1, 'a'), (2, 'b'), (4, 'c'), (5, 'd'), (6, 'e')")
@@ -129,10 +125,8 @@ Public Class J58_60_MoralTests
         Assert.Single(kanten.LIST)
     End Sub
 
-    ' ---- J60 ----------------------------------------------------------------------------
-
     <Fact>
-    Public Sub J60_EvaluationDefaultsAreStoredAndSupportDefaultsSkipBlankNames()
+    Public Sub EvaluationDefaultsAreStoredAndSupportDefaultsSkipBlankNames()
         Dim sy As New ComSys.SY
         sy.L_SY_DOTOKU_HYOKA.LIST.Add(New ComSys.SY_DOTOKU_HYOKA With {.RenNo = 1, .HyokaNm = "よく考えた"})
         sy.L_SY_DOTOKU_HYOKA.LIST.Add(New ComSys.SY_DOTOKU_HYOKA With {.RenNo = 2, .HyokaNm = "話し合った"})

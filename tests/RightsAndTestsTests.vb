@@ -3,9 +3,9 @@ Imports ComShare.CS.clsCst
 Imports clsGlobal = ComShare.GL.clsGlobal
 Imports Xunit
 
-' J06 what the teacher may do, J07 grade/組 existence, J08 clearing mini tests, J09 building
+' What the teacher may do, grade/組 existence, clearing mini tests, building
 ' terms 2 and 3 from term 1's test.
-Public Class J01_09_RightsAndTestsTests
+Public Class RightsAndTestsTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -15,10 +15,10 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J06_SpecialistSubjectsCombinedClassAndLockedTestAccess()
-        J01Seed.Yamada(T)
-        J01Seed.Senka(T, "T1", 5, 9)
-        Dim tc As New TC(T.Db, J01Seed.Sy(), "T1")
+    Public Sub SpecialistSubjectsCombinedClassAndLockedTestAccess()
+        Seed.Yamada(T)
+        Seed.Senka(T, "T1", 5, 9)
+        Dim tc As New TC(T.Db, Seed.Sy(), "T1")
         Assert.True(tc.CheckSenkaSubject(5, 9))
         Assert.False(tc.CheckSenkaSubject(4, 9))
         Assert.False(tc.CheckSenkaSubject(9))
@@ -34,17 +34,17 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J06_OneOrdinaryClassIsNoCombinedClass()
-        J01Seed.Teacher(T, "T1", "山田", 1)
-        J01Seed.Class(T, "T1", "C1", 3, "1")
-        J01Seed.Class(T, "T1", "C2", 3, "2", classKbn:=1)
-        Assert.False(New TC(T.Db, J01Seed.Sy(), "T1").Is複式())
+    Public Sub OneOrdinaryClassIsNoCombinedClass()
+        Seed.Teacher(T, "T1", "山田", 1)
+        Seed.Class(T, "T1", "C1", 3, "1")
+        Seed.Class(T, "T1", "C2", 3, "2", classKbn:=1)
+        Assert.False(New TC(T.Db, Seed.Sy(), "T1").Is複式())
     End Sub
 
     <Fact>
-    Public Sub J07_OtherTeachersClassExists()
-        J01Seed.Teacher(T, "T2", "鈴木", 1)
-        J01Seed.Class(T, "T2", "C9", 3, "1")
+    Public Sub OtherTeachersClassExists()
+        Seed.Teacher(T, "T2", "鈴木", 1)
+        Seed.Class(T, "T2", "C9", 3, "1")
         Assert.True(TC.ExistKumi(T.Db, 3, "1", -1, クラス区分.通常クラス))
         Assert.True(TC.ExistKumiSinki(T.Db, 3, "1", -1, クラス区分.通常クラス))
         clsGlobal.G_TeacherId = "T2"
@@ -55,9 +55,9 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J07_SubjectJoinAndClassKindFilter()
-        J01Seed.Class(T, "T2", "C9", 3, "1", classKbn:=1)
-        J01Seed.Senka(T, "T2", 3, 9)
+    Public Sub SubjectJoinAndClassKindFilter()
+        Seed.Class(T, "T2", "C9", 3, "1", classKbn:=1)
+        Seed.Senka(T, "T2", 3, 9)
         Assert.True(TC.ExistKumi(T.Db, 3, "1", 9, クラス区分.専科クラス))
         Assert.False(TC.ExistKumi(T.Db, 3, "1", 4, クラス区分.専科クラス))
         Assert.False(TC.ExistKumiSinki(T.Db, 3, "1", 9, クラス区分.通常クラス))
@@ -67,13 +67,13 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J08_ClearsTheTermsMiniUnitsOfTheCurrentGradeOnly()
-        J01Seed.Yamada(T)
+    Public Sub ClearsTheTermsMiniUnitsOfTheCurrentGradeOnly()
+        Seed.Yamada(T)
         For Each nen In {3, 5}
             T.Exec("INSERT INTO M_TANGEN_MINI (TeacherId, Nendo, Nen, Gaki, MiniKbn, SubjectCd, TangenCd, TangenNm, Sort, Gengo) VALUES ('T1', 2024, @p0, 1, 1, 3, @p1, 'ミニ', 1, 0)", nen, "M" & nen)
             T.Exec("INSERT INTO M_KANTEN_MINI (TeacherId, Nendo, MiniKbn, TangenCd, Nyujun, KantenCd, RyoikiCd, Haiten) VALUES ('T1', 2024, 1, @p0, 1, 11001, 0, 10)", "M" & nen)
         Next
-        Dim tc As New TC(T.Db, J01Seed.Sy(), "T1")
+        Dim tc As New TC(T.Db, Seed.Sy(), "T1")
         Assert.Single(tc.L_TC_TANGEN_MINI.FindList(3, 1, 1, 3))
         tc.DeleteM_TANGEN_MINI(T.Db, 1, 1, 3)
         Assert.Equal("M5", T.Scalar("SELECT group_concat(TangenCd) FROM M_TANGEN_MINI"))
@@ -92,14 +92,14 @@ Public Class J01_09_RightsAndTestsTests
 
     ''' <summary>A 全科 teacher with class 3-1, term 1 of subject subj on test X1, and the
     ''' catalogue's three-term test set X1..X3 of that subject.</summary>
-    Private Function SetupJ09(testCd As String, Optional subj As Integer = 3, Optional gakisei As Integer = 0, Optional ichiritsu As Integer = 0) As TC
-        J01Seed.Teacher(T, "T1", "山田", 1, gakisei)
-        J01Seed.Class(T, "T1", "C1", 3, "1")
+    Private Function SetupAdoptedTest(testCd As String, Optional subj As Integer = 3, Optional gakisei As Integer = 0, Optional ichiritsu As Integer = 0) As TC
+        Seed.Teacher(T, "T1", "山田", 1, gakisei)
+        Seed.Class(T, "T1", "C1", 3, "1")
         T.Exec("INSERT INTO M_SAIYO (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestCd, IchiritsuFlg, PHanFlg, POmomiFlg, POmomiRitsu, NyuryokuKbn) VALUES ('T1', 2024, 3, 1, @p0, @p1, @p2, 0, 0, 0, 1)", subj, testCd, ichiritsu)
         For g As Integer = 1 To 3
             Fix("INSERT INTO FX_TEST VALUES (2024, @p0, 3, @p1, 3, '01', @p2, 'A', 'J1')", "X" & g, g, subj)
         Next
-        Return New TC(T.Db, J01Seed.Sy(), "T1")
+        Return New TC(T.Db, Seed.Sy(), "T1")
     End Function
 
     ''' <summary>A catalogue unit on the test, with viewpoints given as {P, C, Nyujun, Haiten}.</summary>
@@ -112,8 +112,8 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J09_Term2TestIsBuiltFromTheCatalogueOnce()
-        Dim tc As TC = SetupJ09("X1")
+    Public Sub Term2TestIsBuiltFromTheCatalogueOnce()
+        Dim tc As TC = SetupAdoptedTest("X1")
         FixUnit("X2", "U2", 1, {11, 1, 1, 13})
         Dim tcn As New TCN(メニューNO.単元修正, T.Db, tc.SY, tc, "T1", -1, False, False)
         tc.AutoCreateTestData(T.Db, tc.SY, tcn)
@@ -129,16 +129,16 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J09_BlankTerm1TestSkipsTheSubject()
-        Dim tc As TC = SetupJ09("")
+    Public Sub BlankTerm1TestSkipsTheSubject()
+        Dim tc As TC = SetupAdoptedTest("")
         FixUnit("X2", "U2", 1, {11, 1, 1, 13})
         tc.AutoCreateTestData(T.Db, tc.SY, New TCN(メニューNO.単元修正, T.Db, tc.SY, tc, "T1", -1, False, False))
         Assert.Equal("1,0,0,0,0", Counts())
     End Sub
 
     <Fact>
-    Public Sub J09_TwoTermTeacherHoldsTerm3AndJapaneseCombinesKanjiAndWords()
-        Dim tc As TC = SetupJ09("X1", subj:=1, gakisei:=1, ichiritsu:=1)
+    Public Sub TwoTermTeacherHoldsTerm3AndJapaneseCombinesKanjiAndWords()
+        Dim tc As TC = SetupAdoptedTest("X1", subj:=1, gakisei:=1, ichiritsu:=1)
         FixUnit("X2", "K2", 1, {11, 12, 3, 10}, {11, 13, 4, 15})
         FixUnit("X3", "K3", 8, {12, 1, 1, 20})
         For Each r In {(2, 11, 90), (2, 12, 70), (9, 12, 50)}
@@ -155,8 +155,8 @@ Public Class J01_09_RightsAndTestsTests
     End Sub
 
     <Fact>
-    Public Sub J09_EachGradeGetsItsOwnTerm2Test()
-        J01Seed.Yamada(T)   ' classes in grades 3 and 5
+    Public Sub EachGradeGetsItsOwnTerm2Test()
+        Seed.Yamada(T)   ' classes in grades 3 and 5
         For Each r In {(3, "A"), (5, "E")}
             T.Exec("INSERT INTO M_SAIYO (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestCd, IchiritsuFlg, PHanFlg, POmomiFlg, POmomiRitsu, NyuryokuKbn) VALUES ('T1', 2024, @p0, 1, 3, @p1, 0, 0, 0, 0, 1)", r.Item1, r.Item2 & "1")
             For g As Integer = 1 To 2
@@ -164,7 +164,7 @@ Public Class J01_09_RightsAndTestsTests
             Next
             FixUnit(r.Item2 & "2", "U" & r.Item1, 1, {11, 1, 1, 13})
         Next
-        Dim tc As New TC(T.Db, J01Seed.Sy(), "T1")
+        Dim tc As New TC(T.Db, Seed.Sy(), "T1")
         tc.AutoCreateTestData(T.Db, tc.SY, New TCN(メニューNO.単元修正, T.Db, tc.SY, tc, "T1", -1, False, False))
         Assert.Equal("3|A2,5|E2", T.Scalar("SELECT group_concat(x) FROM (SELECT Nen || '|' || TestCd AS x FROM M_SAIYO WHERE Gaki = 2 ORDER BY Nen)"))
     End Sub

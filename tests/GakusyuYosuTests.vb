@@ -1,9 +1,9 @@
 Imports ComTeacher
 Imports Xunit
 
-' J37 learning summary per template (M_SYOSIKI, M_GAKUSYU_YOSU_SAVE / _SUBJECT_SAVE, S_ defaults);
-' J38 the teacher's own (校務) summary; J39 which subjects get a rating each term.
-Public Class J34_41_GakusyuYosuTests
+' Learning summary per template (M_SYOSIKI, M_GAKUSYU_YOSU_SAVE / _SUBJECT_SAVE, S_ defaults);
+' the teacher's own (校務) summary; which subjects get a rating each term.
+Public Class GakusyuYosuTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -24,7 +24,7 @@ Public Class J34_41_GakusyuYosuTests
     End Sub
 
     <Fact>
-    Public Sub J37_TemplateIsLoadedFromDefaultsSavedAndReadBackForTheLinkedTeacher()
+    Public Sub TemplateIsLoadedFromDefaultsSavedAndReadBackForTheLinkedTeacher()
         Dim yosu As New LIST_TC_GAKUSYU_YOSU_SAVE()
         Dim subj As New LIST_TC_GAKUSYU_YOSU_SUBJECT_SAVE()
         yosu.LoadDefault(T.Db, 3, 1)
@@ -63,7 +63,7 @@ Public Class J34_41_GakusyuYosuTests
     End Sub
 
     <Fact>
-    Public Sub J37_SortWithoutRecordedRangeThrows_SubjectSortReordersOneTerm()
+    Public Sub SortWithoutRecordedRangeThrows_SubjectSortReordersOneTerm()
         Dim yosu As New LIST_TC_GAKUSYU_YOSU_SAVE()
         Assert.Throws(Of NullReferenceException)(Sub() yosu.Sort(3, 1))
 
@@ -76,7 +76,7 @@ Public Class J34_41_GakusyuYosuTests
         Assert.Equal(-1, yosu.FindData(3, 1, 9, 11000).Nen)
     End Sub
     <Fact>
-    Public Sub J38_KoumuDefaultsAreWrittenUnderTheTeacherIdAndCoded()
+    Public Sub KoumuDefaultsAreWrittenUnderTheTeacherIdAndCoded()
         T.Exec("INSERT INTO S_GAKUSYU_YOSU_DEFAULT VALUES (3, 1, 1, 14, 0, '音読', '', 1, 1, 1, 1, 3)")
         Dim koumu As New LIST_TC_GAKUSYU_YOSU_KOUMU(T.Db, "T1", 3)
         Assert.False(koumu.ExistData("T1"))
@@ -96,7 +96,7 @@ Public Class J34_41_GakusyuYosuTests
     End Sub
 
     <Fact>
-    Public Sub J38_TermResetKeepsSubjectOrder_PreviousTermCopy_RowEditsAreWritten()
+    Public Sub TermResetKeepsSubjectOrder_PreviousTermCopy_RowEditsAreWritten()
         Dim koumu As New LIST_TC_GAKUSYU_YOSU_KOUMU(T.Db, "T1", 3)
         koumu.InsertDefaultData("T1", 3, -1, -1, False, False)
         Assert.Equal(0L, T.Scalar("SELECT COUNT(*) FROM M_PRINT_DEFAULT"))
@@ -148,7 +148,7 @@ Public Class J34_41_GakusyuYosuTests
     End Function
 
     <Fact>
-    Public Sub J39_RatedSubjectsPerTermFromTemplateAndKoumu()
+    Public Sub RatedSubjectsPerTermFromTemplateAndKoumu()
         Dim sy As New ComSys.SY
         Dim tc As TC = NewTc(sy)
         Dim yosu As New LIST_TC_GAKUSYU_YOSU_SAVE()

@@ -1,9 +1,9 @@
 Imports ComTeacher
 Imports Xunit
 
-' J40 life and behaviour items (M_SEIKATSU_YOSU_SAVE); J41 special subjects and activities
+' Life and behaviour items (M_SEIKATSU_YOSU_SAVE); special subjects and activities
 ' (M_TOKUGAKU_YOSU_SAVE / _SUBJECT_SAVE).
-Public Class J34_41_SeikatsuTokugakuTests
+Public Class SeikatsuTokugakuTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -25,7 +25,7 @@ Public Class J34_41_SeikatsuTokugakuTests
     End Sub
 
     <Fact>
-    Public Sub J40_LifeItemsPerTemplateAndPerTeacher()
+    Public Sub LifeItemsPerTemplateAndPerTeacher()
         Dim items As New LIST_TC_SEIKATSU_YOSU_SAVE()
         items.LoadDefault(T.Db, 3, 1, "書式A")
         Assert.Equal(2, items.LIST.Count)
@@ -53,7 +53,7 @@ Public Class J34_41_SeikatsuTokugakuTests
     End Sub
 
     <Fact>
-    Public Sub J40_CopyPreviousTermTakesItsLayoutAndOrder()
+    Public Sub CopyPreviousTermTakesItsLayoutAndOrder()
         Dim items As New LIST_TC_SEIKATSU_YOSU_SAVE()
         items.LoadDefault(T.Db, 3, -1, "書式A")
         items.FindData(3, 1, 1).HyojiFlg = 0
@@ -68,7 +68,7 @@ Public Class J34_41_SeikatsuTokugakuTests
     End Sub
 
     <Fact>
-    Public Sub J41_SpecialActivitiesSavedLoadedAndFilled()
+    Public Sub SpecialActivitiesSavedLoadedAndFilled()
         Dim yosu As New LIST_TC_TOKUGAKU_YOSU_SAVE()
         Dim subj As New LIST_TC_TOKUGAKU_YOSU_SUBJECT_SAVE()
         yosu.LoadDefault(T.Db, 3, 1)
@@ -101,7 +101,7 @@ Public Class J34_41_SeikatsuTokugakuTests
     End Sub
 
     <Fact>
-    Public Sub J41_SubjectSortAndPreviousTermCopy()
+    Public Sub SubjectSortAndPreviousTermCopy()
         Dim yosu As New LIST_TC_TOKUGAKU_YOSU_SAVE()
         yosu.LoadDefault(T.Db, 3, -1)
         yosu.SetSubjectSort(3, 1, 12, 0)

@@ -1,9 +1,9 @@
 Imports ComTeacher
 Imports Xunit
 
-' J21–J22: the adopted test per term and subject (M_SAIYO) and the A/B thresholds and weights
+' The adopted test per term and subject (M_SAIYO) and the A/B thresholds and weights
 ' per viewpoint (M_SAIYO_KANTEN).
-Public Class J17_24_SaiyoTests
+Public Class SaiyoTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -12,9 +12,9 @@ Public Class J17_24_SaiyoTests
         T.Dispose()
     End Sub
 
-    ' J21: adopt a test, read the diagnosis codes, then drop term 1 through SetDeleteFlag.
+    ' Adopt a test, read the diagnosis codes, then drop term 1 through SetDeleteFlag.
     <Fact>
-    Public Sub J21_AdoptTestAndDeleteByTerm()
+    Public Sub AdoptTestAndDeleteByTerm()
         Dim lst As New LIST_TC_SAIYO(T.Db, "T1", 3)
         lst.SetData(New TC_SAIYO With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .TestCd = "T31"})
         lst.updateM_SAIYO()
@@ -31,10 +31,10 @@ Public Class J17_24_SaiyoTests
         Assert.Equal(0L, CLng(T.Scalar("SELECT COUNT(*) FROM M_SAIYO")))
     End Sub
 
-    ' J21 checks: a miss, a second choice for a loaded term replacing the first, SetDataHojobo
+    ' A miss, a second choice for a loaded term replacing the first, SetDataHojobo
     ' clearing the test of a new row, Reset, and a too-short term array.
     <Fact>
-    Public Sub J21_FindSetResetRules()
+    Public Sub FindSetResetRules()
         T.Exec("INSERT INTO M_SAIYO (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestCd, IchiritsuFlg) VALUES ('T1', 2024, 3, 3, 3, 'T33', 0)")
         Dim first As New LIST_TC_SAIYO(T.Db, "T1", 3)
         first.SetData(New TC_SAIYO With {.TeacherId = "T1", .Nen = 3, .Gaki = 3, .SubjectCd = 3, .TestCd = "T34", .IchiritsuFlg = 0})
@@ -53,10 +53,10 @@ Public Class J17_24_SaiyoTests
         Assert.Throws(Of IndexOutOfRangeException)(Sub() lst.SetDeleteFlag({True, False}, 3))
     End Sub
 
-    ' J21: GetJunkyo finds the first term of the term system with an adopted test, and the
+    ' GetJunkyo finds the first term of the term system with an adopted test, and the
     ' test's textbook code in the catalogue; a regional code sets ChiikiFlg.
     <Fact>
-    Public Sub J21_GetJunkyo()
+    Public Sub GetJunkyo()
         Dim fix As New ComLib.DB.clsDB
         fix.Connect(ComShare.GL.Path.P_FixPass, False)
         fix.Execute("INSERT INTO FX_TEST (Nendo, TestCd, Nen, Gaki, SubjectCd, SyubetsuCd, JunkyoCd) VALUES (2024, 'T32', 3, 2, 3, 'S1', '12345678901')")
@@ -78,10 +78,10 @@ Public Class J17_24_SaiyoTests
             ComDB.DBGlobal.G_SY = before
         End Try
     End Sub
-    ' J22: default thresholds for two terms, an averaged threshold, and the test values copied
+    ' Default thresholds for two terms, an averaged threshold, and the test values copied
     ' to the supplementary-record rows.
     <Fact>
-    Public Sub J22_DefaultsAverageAndCopyToHojobo()
+    Public Sub DefaultsAverageAndCopyToHojobo()
         Dim lst As New LIST_TC_SAIYOKANTEN(T.Db, "T1", 3)
         lst.SetDefault(New ComSys.SY, {True, True, False}, 3)
         lst.updateM_SAIYO_KANTEN()
@@ -95,10 +95,10 @@ Public Class J17_24_SaiyoTests
         Assert.Equal("75,55", T.Scalar("SELECT RitsuA || ',' || RitsuB FROM M_SAIYO_KANTEN WHERE Gaki = 1 AND TestKbn = 2 AND KantenCd = 12"))
     End Sub
 
-    ' J22 checks: the threshold-only SetData on a loaded row, Reset, an empty average, and a
+    ' The threshold-only SetData on a loaded row, Reset, an empty average, and a
     ' term array that is too short.
     <Fact>
-    Public Sub J22_SetDataResetAndErrors()
+    Public Sub SetDataResetAndErrors()
         T.Exec("INSERT INTO M_SAIYO_KANTEN (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestKbn, KantenCd, RitsuA, RitsuB, TestOmomi, HojoOmomi) VALUES ('T1', 2024, 3, 1, 3, 1, 11, 80, 60, 1, 0.5)")
         Dim lst As New LIST_TC_SAIYOKANTEN(T.Db, "T1", 3)
         lst.SetData(New TC_SAIYOKANTEN With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .TestKbn = 1, .KantenCd = 11, .RitsuA = 70, .RitsuB = 50, .TestOmomi = 2}, True, False)

@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports Xunit
 Imports G = ComShare.GL.clsGlobal
 
-' J42–J45: term dates and school weeks (M_PERIOD, M_PERIOD_WEEK, M_SYUUAN*), school days,
+' Term dates and school weeks (M_PERIOD, M_PERIOD_WEEK, M_SYUUAN*), school days,
 ' the teacher's schedule (M_YOTEI) and the school-wide (ZENKO) schedule.
-Public Class J42_45_PeriodYoteiTests
+Public Class PeriodYoteiTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -13,7 +13,7 @@ Public Class J42_45_PeriodYoteiTests
         T.Dispose()
     End Sub
 
-    ''' <summary>The J42 example: three terms of 2024.</summary>
+    ''' <summary>The example: three terms of 2024.</summary>
     Private Shared Function ThreeTerms() As TC_PERIOD
         Return New TC_PERIOD With {.TeacherId = "T1", .Gakisei = 1,
             .Period1F = "20240401", .Period1T = "20240719", .Period2F = "20240826",
@@ -41,7 +41,7 @@ Public Class J42_45_PeriodYoteiTests
     End Function
 
     <Fact>
-    Public Sub J42_SaveTermsThenBuildWeeksAndTrimPlans()
+    Public Sub SaveTermsThenBuildWeeksAndTrimPlans()
         T.Exec("INSERT INTO M_PERIOD (TeacherId, Nendo, Gakisei) VALUES ('T1', 2023, 0)")
         Dim periods As New LIST_TC_PERIOD(T.Db, "T1")
         periods.SetData(ThreeTerms())
@@ -68,7 +68,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J42_ShorterTermDropsItsStaleWeekRows()
+    Public Sub ShorterTermDropsItsStaleWeekRows()
         Dim p As TC_PERIOD = ThreeTerms()
         Dim weeks As LIST_TC_PERIOD_WEEK = SavedWeeks(p)
         p.Period3T = "20250228"
@@ -80,7 +80,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J42_TwoTermsSkipWeeksInsideABreakAndTrimTheEdge()
+    Public Sub TwoTermsSkipWeeksInsideABreakAndTrimTheEdge()
         ' Gakisei 0: Period3 is a break from Wednesday 24 July to Sunday 25 August.
         Dim p As New TC_PERIOD With {.TeacherId = "T1", .Gakisei = 0,
             .Period1F = "20240401", .Period1T = "20240930", .Period2F = "20241001", .Period2T = "20250325",
@@ -97,7 +97,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J42_CopyFromZenkoTakesTheSchoolTermsAsTheTeachers()
+    Public Sub CopyFromZenkoTakesTheSchoolTermsAsTheTeachers()
         T.Exec("INSERT INTO M_PERIOD (TeacherId, Nendo, Gakisei, Period1F, Period1T, Period2F, Period2T, Period3F, Period3T, JidoSyuuan, ZenkoFlg, KanryoFlg) VALUES ('ZENKO', 2024, 1, '20240401', '20240719', '20240826', '20241227', '20250107', '20250325', 0, 0, 0)")
         T.Exec("INSERT INTO M_PERIOD_WEEK VALUES ('ZENKO', 2024, 1, 1, '20240401', '20240407', '20240401', '20240407')")
         Dim tcn As New TCN()
@@ -115,7 +115,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J43_FindWeeksAndCountSchoolDays()
+    Public Sub FindWeeksAndCountSchoolDays()
         Dim weeks As LIST_TC_PERIOD_WEEK = SavedWeeks(ThreeTerms())
         Assert.Equal("20240513", weeks.FindWeek(#5/15/2024#).Monday)
         Assert.Equal(4, weeks.BeforeWeek(5).Week)
@@ -131,7 +131,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J43_DatesOutsideTheWeeksFallToTheNextOrLastWeek()
+    Public Sub DatesOutsideTheWeeksFallToTheNextOrLastWeek()
         Dim weeks As LIST_TC_PERIOD_WEEK = SavedWeeks(ThreeTerms())
         Assert.Equal(17, weeks.FindWeek(#8/1/2024#).Week)          ' summer gap: next week
         Assert.Equal(1, weeks.FindWeek(#3/1/2024#).Week)           ' before the year: first week
@@ -145,7 +145,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J43_EmptyWeeksAndBadDates()
+    Public Sub EmptyWeeksAndBadDates()
         Dim weeks As New LIST_TC_PERIOD_WEEK(T.Db, "T1")
         Assert.True(weeks.Is期間外("20240510"))
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() weeks.FindWeek(#5/10/2024#))
@@ -155,7 +155,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J43_SchoolDaysFollowTheScheduleAndTheBreaks()
+    Public Sub SchoolDaysFollowTheScheduleAndTheBreaks()
         AddYotei("T1", "20240510", 0, "開校記念日", 1)   ' a Friday off
         AddYotei("T1", "20240518", 0, "授業参観", 0)     ' a Saturday school day
         Dim yotei As New LIST_TC_YOTEI(T.Db, "T1")
@@ -170,14 +170,14 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J43_TheTermsLastDayIsCounted()
+    Public Sub TheTermsLastDayIsCounted()
         Dim p As TC_PERIOD = ThreeTerms()
         p.Period1F = "20240408"
         Assert.Equal(15, p.日数取得(1, "202407", New LIST_TC_YOTEI(T.Db, "T1")))   ' 1–19 July
     End Sub
 
     <Fact>
-    Public Sub J44_KeepTheTeachersSchedule()
+    Public Sub KeepTheTeachersSchedule()
         Dim y As New LIST_TC_YOTEI(T.Db, "T1")
         y.SetData(New TC_YOTEI With {.TeacherId = "T1", .datDate = "20240510", .Yotei = "遠足", .KyujitsuFlg = 0})
         y.updateM_YOTEI()
@@ -193,7 +193,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J44_EntriesThatOnlyRepeatTheCalendarAreNotStored()
+    Public Sub EntriesThatOnlyRepeatTheCalendarAreNotStored()
         Dim y As New LIST_TC_YOTEI(T.Db, "T1")
         y.SetData(New TC_YOTEI With {.TeacherId = "T1", .datDate = "20240513", .KyujitsuFlg = 0})   ' Monday, no text
         y.SetData(New TC_YOTEI With {.TeacherId = "T1", .datDate = "20240518", .KyujitsuFlg = 0})   ' Saturday at school
@@ -213,7 +213,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J44_EmptyZenkoListIsSeededWithTheDefaultHolidays()
+    Public Sub EmptyZenkoListIsSeededWithTheDefaultHolidays()
         Dim sy As New ComSys.SY
         sy.L_SY_DEFAULT_SAIJITSU.LIST.Add(New ComSys.SY_DEFAULT_SAIJITSU With {.SaijitsuDate = #5/3/2024#, .Yotei = "憲法記念日"})
         Dim old As ComSys.SY = ComDB.DBGlobal.G_SY
@@ -233,7 +233,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J44_InstructorReadsOnlyItsClassRows()
+    Public Sub InstructorReadsOnlyItsClassRows()
         T.Exec("INSERT INTO M_YOTEI (TeacherId, ClassId, Nendo, Nen, Date, Yotei, KyujitsuFlg) VALUES ('T1', 'C1', 2024, 0, '20240510', 'A', 0), ('T1', 'C2', 2024, 0, '20240511', 'B', 0)")
         G.G_TeacherKbn = 4
         Dim y As New LIST_TC_YOTEI(T.Db, "T1")
@@ -244,7 +244,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J45_MergeTheSchoolScheduleAndPublishIt()
+    Public Sub MergeTheSchoolScheduleAndPublishIt()
         AddYotei("ZENKO", "20240510", 0, "避難訓練", 0)
         AddYotei("ZENKO", "20240510", 2, "遠足", 0)
         AddYotei("ZENKO", "20240513", 0, "振替休日", 1)
@@ -271,7 +271,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J45_DayEditedThroughTheZenkoSlotsIsSaved()
+    Public Sub DayEditedThroughTheZenkoSlotsIsSaved()
         AddYotei("ZENKO", "20240510", 0, "避難訓練", 0)
         Dim y As New LIST_TC_YOTEI(T.Db, "ZENKO")
         Dim day As LIST_TC_ZENKO_YOTEI = y.FIndZenko(#5/11/2024#)
@@ -286,7 +286,7 @@ Public Class J42_45_PeriodYoteiTests
     End Sub
 
     <Fact>
-    Public Sub J45_FromZenkoShowsTheRowsTheTeacherMaySee()
+    Public Sub FromZenkoShowsTheRowsTheTeacherMaySee()
         AddYotei("ZENKO", "20240510", 0, "避難訓練", 0)
         AddYotei("ZENKO", "20240510", 3, "遠足", 1)
         AddYotei("ZENKO", "20240510", 5, "林間", 0)

@@ -2,9 +2,9 @@ Imports ComTeacher
 Imports ComShare.CS
 Imports Xunit
 
-' J27 aggregation groups, J28 unit test points, J29 units under a report viewpoint, J30 elective
-' units, J31 viewpoint texts, J32 diagnosis notes and sentence endings, J33 comment-import status.
-Public Class J25_33_GroupCommentTests
+' Aggregation groups, unit test points, units under a report viewpoint, elective
+' units, viewpoint texts, diagnosis notes and sentence endings, comment-import status.
+Public Class GroupCommentTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -39,10 +39,8 @@ Public Class J25_33_GroupCommentTests
         Return String.Join(",", l.Select(Function(x) x.TangenCd))
     End Function
 
-    ' ---------- J27 ----------
-
     <Fact>
-    Public Sub J27_GroupsAreSavedAndPickedPerTermAndSubject()
+    Public Sub GroupsAreSavedAndPickedPerTermAndSubject()
         SeedTangen(1, "U9", 4)
         Dim tcn As TCN = NewTcn(clsCst.メニューNO.無学年_福留補助単元作成)
         tcn.L_TC_FUKUNAME.SetData(New TC_FUKUNAME With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .SyukeiCd = 2, .SyukeiNm = "計算"})
@@ -63,7 +61,7 @@ Public Class J25_33_GroupCommentTests
     End Sub
 
     <Fact>
-    Public Sub J27_NormalUnitCountsOnlyWhenTheAdoptedTestTakesThem()
+    Public Sub NormalUnitCountsOnlyWhenTheAdoptedTestTakesThem()
         SeedTangen(1, "U9", CInt(clsCst.単元区分.通常))
         T.Exec("INSERT INTO M_TANGEN_FUKU (TeacherId, Nendo, Nen, Gaki, TangenCd, SyukeiCd) VALUES ('T1', 2024, 3, 1, 'U9', 2)")
         SeedSaiyo(1, "T31", 0)
@@ -75,10 +73,8 @@ Public Class J25_33_GroupCommentTests
         Assert.Empty(tcn.L_TC_TANGEN_FUKU.PickupSyukeiNo(tcn, 1, 4))   ' another subject
     End Sub
 
-    ' ---------- J28 ----------
-
     <Fact>
-    Public Sub J28_UnitPointsAreInsertedThenUpdated()
+    Public Sub UnitPointsAreInsertedThenUpdated()
         Dim L As New LIST_TC_TANGEN_HAI(T.Db, "T1", 3)
         L.SetData(New TC_TANGEN_HAI With {.TeacherId = "T1", .Nen = 3, .SubjectCd = 3, .TangenCd = "U9", .Haiten1 = 50, .Haiten2 = 30, .Haiten3 = 20})
         L.updateM_TANGEN_HAI()
@@ -91,10 +87,8 @@ Public Class J25_33_GroupCommentTests
         Assert.Equal(-1, L.FindData("U8").Haiten1)
     End Sub
 
-    ' ---------- J29 ----------
-
     <Fact>
-    Public Sub J29_UnitsUnderAReportViewpoint()
+    Public Sub UnitsUnderAReportViewpoint()
         SeedTangen(1, "U9", 4)
         Dim tcn As TCN = NewTcn(clsCst.メニューNO.学習評定入力)
         tcn.L_TC_TANGEN_HYOKA.SetData(New TC_TANGEN_HYOKA With {.TeacherId = "T1", .Nen = 3, .Gaki = 1, .SubjectCd = 3, .TangenCd = "U9", .KantenCd = 11})
@@ -109,10 +103,8 @@ Public Class J25_33_GroupCommentTests
         Assert.Equal("", L.FindData(2, 3, "U9").TangenCd)
     End Sub
 
-    ' ---------- J30 ----------
-
     <Fact>
-    Public Sub J30_OnlySelectedElectiveUnitsArePicked()
+    Public Sub OnlySelectedElectiveUnitsArePicked()
         SeedTangen(1, "U9", 4)
         SeedTangen(2, "U8", 4)
         SeedSaiyo(1, "T31", 1)
@@ -128,10 +120,8 @@ Public Class J25_33_GroupCommentTests
         Assert.Empty(tcn.L_TC_TANGEN.PickupTangen(tcn, 3))
     End Sub
 
-    ' ---------- J31 ----------
-
     <Fact>
-    Public Sub J31_OwnViewpointTextOrTheCatalogueText()
+    Public Sub OwnViewpointTextOrTheCatalogueText()
         Dim fix As New ComLib.DB.clsDB
         fix.Connect(ComShare.GL.Path.P_FixPass, False)
         fix.Execute("INSERT INTO FX_HYOKA (Nen, SubjectCd, KantenCd, KantenNm) VALUES (3, 3, 12, '考えている')", Array.Empty(Of Object))
@@ -147,8 +137,6 @@ Public Class J25_33_GroupCommentTests
         Assert.Equal(-1, tcn.L_TC_HYOKA.FindData(3, 12).KantenCd)   ' the fallback adds nothing
     End Sub
 
-    ' ---------- J32 ----------
-
     Private Function NewFx() As ComTangen.FX
         Dim fix As New ComLib.DB.clsDB
         fix.Connect(ComShare.GL.Path.P_FixPass, False)
@@ -162,7 +150,7 @@ Public Class J25_33_GroupCommentTests
     End Function
 
     <Fact>
-    Public Sub J32_DefaultDiagnosisNoteIsWrittenAndFound()
+    Public Sub DefaultDiagnosisNoteIsWrittenAndFound()
         SeedSaiyo(1, "T31", 1)
         Dim fx As ComTangen.FX = NewFx()
         Dim tcn As TCN = NewTcn(clsCst.メニューNO.診断登録)
@@ -187,7 +175,7 @@ Public Class J25_33_GroupCommentTests
     End Sub
 
     <Fact>
-    Public Sub J32_WithoutAnAdoptedTestOldNotesAreDeletedAndNothingIsFound()
+    Public Sub WithoutAnAdoptedTestOldNotesAreDeletedAndNothingIsFound()
         SeedSaiyo(1, "", 1)
         T.Exec("INSERT INTO M_SINDAN_KAN (TeacherId, Nendo, Nen, SubjectCd, TestCd, KantenCd, Hyoka, Sindanbun) VALUES ('T1', 2024, 3, 3, 'T31', 11, 'C', '古い')")
         Dim fx As ComTangen.FX = NewFx()
@@ -199,10 +187,8 @@ Public Class J25_33_GroupCommentTests
         Assert.Equal("", miss.TestCd)
     End Sub
 
-    ' ---------- J33 ----------
-
     <Fact>
-    Public Sub J33_ImportStatusIsWrittenAndLoadedByTc()
+    Public Sub ImportStatusIsWrittenAndLoadedByTc()
         Dim s As New TC_SYOSETSU_GAKUTORE With {.TeacherId = "T1", .Nen = 3, .SubjectCd = 3, .TangenCd = "U9", .Gengo = 0, .Status = 1}
         s.updateM_SYOSETSU_GAKUTORE(T.Db)
         Assert.Equal("2024:1", T.Db.Fill("SELECT Nendo, Status FROM M_SYOSETSU_GAKUTORE WHERE TeacherId = 'T1' AND TangenCd = 'U9'").Rows.Cast(Of DataRow).Select(Function(r) $"{r!Nendo}:{r!Status}").Single)

@@ -3,8 +3,8 @@ Imports ComShare.CS.clsCst
 Imports clsGlobal = ComShare.GL.clsGlobal
 Imports Xunit
 
-' Seeding shared by the J01–J09 test files.
-Friend Module J01Seed
+' Seeding shared by the test files of the teacher context, rights and tests.
+Friend Module Seed
     ''' <summary>M_SENSEI row: teacher, name, kind, 学期制 code.</summary>
     Friend Sub Teacher(t As TestDb, id As String, nm As String, kbn As Integer, Optional gakisei As Integer = 0)
         t.Exec("INSERT INTO M_SENSEI (TeacherId, TeacherNm, TeacherKbn, Gakisei, F1, T1, F2, T2, F3, T3) VALUES (@p0, @p1, @p2, @p3, -1, -1, -1, -1, -1, -1)", id, nm, kbn, gakisei)
@@ -19,7 +19,7 @@ Friend Module J01Seed
         t.Exec("INSERT INTO M_SENKA_TANTO (TeacherId, Nendo, Nen, SubjectCd) VALUES (@p0, 2024, @p1, @p2)", id, nen, subj)
     End Sub
 
-    ''' <summary>The J01 worked example: 山田 (全科, three terms) with classes 3-1 and 5-2.</summary>
+    ''' <summary>The worked example: 山田 (全科, three terms) with classes 3-1 and 5-2.</summary>
     Friend Sub Yamada(t As TestDb)
         Teacher(t, "T1", "山田", 1)
         [Class](t, "T1", "C1", 3, "1")
@@ -42,8 +42,8 @@ Friend Module J01Seed
     End Function
 End Module
 
-' J01 log a teacher in / refresh; J02 the teacher-less context.
-Public Class J01_09_ContextTests
+' Log a teacher in / refresh; the teacher-less context.
+Public Class ContextTests
     Implements IDisposable
 
     Private ReadOnly T As New TestDb
@@ -53,7 +53,7 @@ Public Class J01_09_ContextTests
     End Sub
 
     <Fact>
-    Public Sub J01_LoginLoadsTheTeachersLists()
+    Public Sub LoginLoadsTheTeachersLists()
         Yamada(T)
         Senka(T, "T1", 5, 9)
         T.Exec("INSERT INTO M_KOMOKU (TeacherId, RenNo, Gkatsu) VALUES ('T1', 1, '係')")
@@ -82,7 +82,7 @@ Public Class J01_09_ContextTests
     End Sub
 
     <Fact>
-    Public Sub J01_LoginByProfileRow()
+    Public Sub LoginByProfileRow()
         Yamada(T)
         Dim tc As New TC(T.Db, Sy(), New TC_INFO With {.TeacherId = "T1"})
         Assert.Equal("山田", tc.D_TC_INFO.TeacherNm)
@@ -90,14 +90,14 @@ Public Class J01_09_ContextTests
     End Sub
 
     <Fact>
-    Public Sub J01_UnknownTeacherOrNoProfileThrows()
+    Public Sub UnknownTeacherOrNoProfileThrows()
         Yamada(T)
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() New TC(T.Db, Sy(), "NOPE"))
         Assert.Throws(Of NullReferenceException)(Function() New TC(T.Db, Sy(), CType(Nothing, TC_INFO)))
     End Sub
 
     <Fact>
-    Public Sub J01_ZenkoAccountGetsNoClassesAndZenkoSchedule()
+    Public Sub ZenkoAccountGetsNoClassesAndZenkoSchedule()
         Teacher(T, "Z1", "管理", 3)
         [Class](T, "Z1", "CZ", 3, "1")
         T.Exec("INSERT INTO M_YOTEI (TeacherId, ClassId, Nendo, Nen, Date, Yotei, KyujitsuFlg) VALUES ('ZENKO', '', 2024, 0, '20240501', '遠足', 0)")
@@ -109,7 +109,7 @@ Public Class J01_09_ContextTests
     End Sub
 
     <Fact>
-    Public Sub J01_MissingPeriodTableIsSkipped()
+    Public Sub MissingPeriodTableIsSkipped()
         Yamada(T)
         T.Exec("DROP TABLE M_PERIOD")
         T.Exec("DROP TABLE M_YOTEI")
@@ -119,7 +119,7 @@ Public Class J01_09_ContextTests
     End Sub
 
     <Fact>
-    Public Sub J02_TeacherlessContextLoadsCommentListsLater()
+    Public Sub TeacherlessContextLoadsCommentListsLater()
         T.Exec("INSERT INTO M_SINDAN_BUNMATSU (TeacherId, Nendo, Nen, SubjectCd, Hyoka, Bunmatsu) VALUES ('T1', 2024, 3, 3, 'A', 'です。')")
         Dim tc As New TC(T.Db)
         Assert.Empty(tc.L_TC_SINDAN_BUNMATSU.LIST)
