@@ -497,10 +497,6 @@ Public Class LIST_TC_PRINT_DEFAULT
         週案印刷情報.月別単元配当表 = FindData("F_SyuuanPrint3")
 
         Dim 初期化 As Boolean = False
-        Dim 週案印刷有 As Boolean = String.IsNullOrEmpty(週案印刷情報.週案印刷.TeacherId) = False
-        Dim 学級通信有 As Boolean = String.IsNullOrEmpty(週案印刷情報.学級通信.TeacherId) = False
-        Dim 月別単元配当表有 As Boolean = String.IsNullOrEmpty(週案印刷情報.月別単元配当表.TeacherId) = False
-        Dim 週案組名有 As Boolean = String.IsNullOrEmpty(週案印刷情報.週案組名.TeacherId) = False
 
         ' A font size of 0 means the stored settings are treated as never initialised. All four
         ' rows below then fall into their default branches, even when they exist.
@@ -585,7 +581,7 @@ Public Class LIST_TC_PRINT_DEFAULT
 
             週案印刷情報.週案印刷.AddFlg = 1
             ' Adding the row to LIST lets updateM_PRINT_DEFAULT save it.
-            If 週案印刷有 = False Then
+            If LIST.Contains(週案印刷情報.週案印刷) = False Then
                 LIST.Add(週案印刷情報.週案印刷)
             End If
 
@@ -636,7 +632,7 @@ Public Class LIST_TC_PRINT_DEFAULT
             週案印刷情報.通信予備欄２ = False
             週案印刷情報.通信予備欄３ = False
 
-            If 学級通信有 = False Then
+            If LIST.Contains(週案印刷情報.学級通信) = False Then
                 LIST.Add(週案印刷情報.学級通信)
             End If
 
@@ -654,7 +650,7 @@ Public Class LIST_TC_PRINT_DEFAULT
                 週案印刷情報.月別単元配当表.Value(i) = "1"
             Next
 
-            If 月別単元配当表有 = False Then
+            If LIST.Contains(週案印刷情報.月別単元配当表) = False Then
                 LIST.Add(週案印刷情報.月別単元配当表)
             End If
 
@@ -669,7 +665,7 @@ Public Class LIST_TC_PRINT_DEFAULT
 
             週案印刷情報.組名 = prmTC.L_TC_CLASS.FindData(prmTC.D_TC_INFO.TeacherId, ComShare.GL.clsGlobal.G_ClassId).Kumi
 
-            If 週案組名有 = False Then
+            If LIST.Contains(週案印刷情報.週案組名) = False Then
                 LIST.Add(週案印刷情報.週案組名)
             End If
 

@@ -531,7 +531,7 @@ Public Class LIST_TC_TANGEN_HOJO
                 Dim TH As TC_TANGEN_HOJO = FindData(prmSubjectCd, prmTangenCd, -1, 1)
                 TH.Komoku = FX_KANTEN_HOJO.Komoku
                 TH.UseTest = FX_KANTEN_HOJO.UseTest
-                If LIST.Exists(Function(x) x Is TH) = False Then
+                If LIST.Contains(TH) = False Then
                     TH.TeacherId = GL.clsGlobal.G_TeacherId
                     TH.Nen = GL.clsGlobal.G_Nen
                     TH.SubjectCd = prmSubjectCd
