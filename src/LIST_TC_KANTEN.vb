@@ -170,6 +170,11 @@ Public Class LIST_TC_KANTEN
             ' An always-true condition, so each optional filter below can begin with AND.
             _SQL.AppendLine("     0 = 0 ")
 
+            If Not _DB.読込時に年度を無視 Then
+                _SQL.AppendLine(" AND ")
+                _SQL.AppendLine("     A.Nendo = @p0")
+            End If
+
             ' An empty teacher id loads rows for every teacher.
             If String.IsNullOrEmpty(prmTeacherId) = False Then
                 _SQL.AppendLine(" AND ")
@@ -191,7 +196,7 @@ Public Class LIST_TC_KANTEN
             _SQL.AppendLine("     ,A.TangenCd ")
             _SQL.AppendLine("     ,A.Nyujun ")
 
-            _Rec = _DB.Fill(_SQL.ToString)
+            _Rec = _DB.Fill(_SQL.ToString, ComShare.GL.clsGlobal.G_Nendo)
 
             Return _Rec
 

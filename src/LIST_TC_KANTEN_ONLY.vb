@@ -117,6 +117,10 @@ Public Class LIST_TC_KANTEN_ONLY
             ' The always-true condition lets each filter below start with AND.
             strSQL.AppendLine("     0 = 0 ")
 
+            If Not _DB.読込時に年度を無視 Then
+                strSQL.AppendLine(" AND ")
+                strSQL.AppendLine("     A.Nendo = @p0")
+            End If
             ' 教師ID
             strSQL.AppendLine(" AND ")
             strSQL.AppendLine("     A.TeacherId = " & gfncNullCnvStr(prmTeacherId))
@@ -143,7 +147,7 @@ Public Class LIST_TC_KANTEN_ONLY
             strSQL.AppendLine("     ,A.KantenCd ")
 
             ' 取得データーテーブル返し
-            ret = _DB.Fill(strSQL.ToString)
+            ret = _DB.Fill(strSQL.ToString, ComShare.GL.clsGlobal.G_Nendo)
 
             Return ret
         Catch ex As Exception

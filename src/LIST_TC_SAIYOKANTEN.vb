@@ -119,6 +119,11 @@ Public Class LIST_TC_SAIYOKANTEN
                 End If
             End If
 
+            If Not _DB.読込時に年度を無視 Then
+                sbSQL.AppendLine(" AND ")
+                sbSQL.AppendLine("     Nendo = @p0")
+            End If
+
             If prmNen <> -1 Then
                 sbSQL.AppendLine(" AND ")
                 sbSQL.AppendLine("     Nen = " & ComShare.clsUtil.gfncNullCnvInt(prmNen.ToString()))  'gfncNullCnvInt:数値型変換
@@ -130,7 +135,7 @@ Public Class LIST_TC_SAIYOKANTEN
             sbSQL.AppendLine("     ,TestKbn ")
             sbSQL.AppendLine("     ,KantenCd ")
 
-            dt = _DB.Fill(sbSQL.ToString)
+            dt = _DB.Fill(sbSQL.ToString, ComShare.GL.clsGlobal.G_Nendo)
 
 
             Return dt

@@ -112,6 +112,10 @@ Public Class LIST_TC_TANGEN_SYO
             Sql.AppendLine(" WHERE ")
             ' Always-true condition so each optional filter can begin with AND.
             Sql.AppendLine("     0 = 0 ")
+            If Not _DB.読込時に年度を無視 Then
+                Sql.AppendLine(" AND ")
+                Sql.AppendLine("     A.Nendo = @p0")
+            End If
             ' An empty teacher ID or a Nen of -1 drops that filter.
             If (Not String.IsNullOrEmpty(prmTeacherId)) Then
                 Sql.AppendLine(" AND ")
@@ -127,7 +131,7 @@ Public Class LIST_TC_TANGEN_SYO
             Sql.AppendLine("     ,A.SubjectCd ")
             Sql.AppendLine("     ,A.TangenCd ")
             Sql.AppendLine("     ,A.RenNo")
-            SelectData = _DB.Fill(Sql.ToString)
+            SelectData = _DB.Fill(Sql.ToString, ComShare.GL.clsGlobal.G_Nendo)
         Catch ex As Exception
             Throw
         End Try

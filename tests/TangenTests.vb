@@ -195,4 +195,21 @@ Public Class TangenTests
         Assert.Equal(1, only.FindData(2, 3, 12).HoryuFlg)
         Assert.Equal(-1, only.FindData(3, 3, 12).KantenCd)
     End Sub
+
+    ' Last year's unit of the same code, with its viewpoint, sub-question and thresholds,
+    ' stays out of this year's lists.
+    <Fact>
+    Public Sub ListsLoadOnlyTheCurrentYear()
+        SeedUnit("U1", 1, 1)
+        SeedKanten("U1", 1, 11, 1, 10, 8, 6)
+        T.Exec("INSERT INTO S_KANTEN (SubjectCd, KantenCd, KantenNm) VALUES (3, 11, '知識・技能'), (3, 12, '思考・判断・表現')")
+        T.Exec("INSERT INTO M_TANGEN (TeacherId, Nendo, Nen, Gaki, SubjectCd, TangenCd, TangenKbn, HoryuFlg) VALUES ('T1', 2023, 3, 1, 3, 'U1', 1, 0)")
+        T.Exec("INSERT INTO M_KANTEN (TeacherId, Nendo, TangenCd, Nyujun, KantenCd, RyoikiCd, Haiten) VALUES ('T1', 2023, 'U1', 2, 12, 1, 30)")
+        T.Exec("INSERT INTO M_TANGEN_SYO (TeacherId, Nendo, Nen, SubjectCd, TangenCd, RenNo, KantenCd, RyoikiCd, Haiten) VALUES ('T1', 2023, 3, 3, 'U1', 1, 12, 1, 9)")
+        T.Exec("INSERT INTO M_SAIYO_KANTEN (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestKbn, KantenCd, RitsuA) VALUES ('T1', 2023, 3, 1, 3, 1, 12, 90)")
+        Assert.Equal(10, New LIST_TC_KANTEN(T.Db, "T1", 3).FindList(1).Single.Haiten)
+        Assert.Equal(11, New LIST_TC_KANTEN_ONLY(T.Db, "T1", 3).LIST.Single.KantenCd)
+        Assert.Empty(New LIST_TC_TANGEN_SYO(T.Db, "T1", 3).LIST)
+        Assert.Empty(New LIST_TC_SAIYOKANTEN(T.Db, "T1", 3).LIST)
+    End Sub
 End Class
