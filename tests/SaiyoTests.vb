@@ -32,7 +32,8 @@ Public Class SaiyoTests
     End Sub
 
     ' A miss, a second choice for a loaded term replacing the first, SetDataHojobo
-    ' clearing the test of a new row, Reset, and a too-short term array.
+    ' finding a loaded row on a fresh list and clearing the test of a new row, Reset, and
+    ' a too-short term array.
     <Fact>
     Public Sub FindSetResetRules()
         T.Exec("INSERT INTO M_SAIYO (TeacherId, Nendo, Nen, Gaki, SubjectCd, TestCd, IchiritsuFlg) VALUES ('T1', 2024, 3, 3, 3, 'T33', 0)")
@@ -42,6 +43,8 @@ Public Class SaiyoTests
         Assert.Equal("T34", T.Scalar("SELECT TestCd FROM M_SAIYO WHERE Gaki = 3"))
 
         Dim lst As New LIST_TC_SAIYO(T.Db, "T1", 3)
+        lst.SetDataHojobo(New TC_SAIYO With {.TeacherId = "T1", .Nen = 3, .Gaki = 3, .SubjectCd = 3}, False, False)
+        Assert.Single(lst.FindList(3))
         Assert.Equal("", lst.FindData(2, 3).TestCd)
         Assert.Equal("T34", lst.FindData("T1", 3, 3, 3).TestCd)
         lst.SetDataHojobo(New TC_SAIYO With {.TeacherId = "T1", .Nen = 3, .Gaki = 2, .SubjectCd = 3, .TestCd = "X"}, True, True)
